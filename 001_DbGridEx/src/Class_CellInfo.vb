@@ -52,6 +52,15 @@ Public Enum LineEditMode
     DeletedNewLine = -2
 End Enum
 
+''' <summary>
+''' Values of the hidden change and lock fields: 0 unchanged or unlocked, 1 changed or locked.
+''' </summary>
+Public Enum DataStatus
+    RecordNonChanged = 0
+    RecordChanged = 1
+    RecordLock = 1
+End Enum
+
 Public Enum LineChange
     UpLine = -1
     DownLine = 1

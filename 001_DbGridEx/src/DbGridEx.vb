@@ -53,6 +53,9 @@ Public Class DbGridEx
 
         'このコールは、Windows フォーム デザイナで必要です。
         InitializeComponent()
+        ' Headers and cells are drawn on the grid through CreateGraphics, which a double-buffered
+        ' grid paints over, so the grid's protected DoubleBuffered is switched off.
+        GetType(Control).GetProperty("DoubleBuffered", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(_DGV, False, Nothing)
 
         insPub.fncinitPub(Me._DGV)
         insPub.Controls.TEXTE = _TextE
@@ -1983,15 +1986,15 @@ Public Class DbGridEx
         insPub.Resources.dgvGraph.SetClip(insPub.fncClipAria())
 
         For x = 0 To insPub.Systems.ColumnCount - 1
-            If insPub.Arias(x).HeaderActive() = True Then
+            If insPub.Arias(x).HeaderActive = True Then
                 ' The first header line starts one pixel lower, so its top edge is drawn inside
                 ' the header band.
-                If insPub.Columns(x).HeaderLineNoFrom() = 0 Then
+                If insPub.Columns(x).HeaderLineNoFrom = 0 Then
                     LOffset = 1
                 Else
                     LOffset = 0
                 End If
-                dspString = insPub.Columns(x).HeaderText()
+                dspString = insPub.Columns(x).HeaderText
                 Call insPub.fncAriaMake(x, 0, True)
                 X1 = insPub.Jobs.X1
                 X2 = insPub.Jobs.X2
@@ -2850,7 +2853,7 @@ Loops:
         End If
         insPub.fncCursorSet(ColumnNo, DispLine)
 
-        rctX1 = insPub.Controls.DGV.FirstDisplayedCell.RowIndex
+        rctX1 = insPub.Controls.DGV.FirstDisplayedScrollingRowIndex
         rctX2 = insPub.Controls.DGV.DisplayedRowCount(True)
 
         Call insPub.fncAriaMake(ColumnNo, DispLine, False)
@@ -3375,7 +3378,7 @@ Loops:
         insPub.Cursors.MouseX = X
         insPub.Cursors.MouseY = Y
 
-        rctX1 = insPub.Controls.DGV.FirstDisplayedCell.RowIndex
+        rctX1 = insPub.Controls.DGV.FirstDisplayedScrollingRowIndex
         rctX2 = insPub.Controls.DGV.DisplayedRowCount(True)
 
         bitCheck = False

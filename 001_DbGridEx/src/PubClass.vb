@@ -426,7 +426,7 @@ Public Class PubClass
         Dim StartLine As Integer
         ' With no rows there is no displayed cell to read, so the top line is taken as 0.
         If Controls.DGV.RowCount > 0 Then
-            StartLine = Controls.DGV.FirstDisplayedCell.RowIndex
+            StartLine = Controls.DGV.FirstDisplayedScrollingRowIndex
         Else
             StartLine = 0
         End If
@@ -832,7 +832,7 @@ Public Class PubClass
     End Function
     ''' <summary>
     ''' Marks a table row as changed unless its lock field is nonzero. NewLine becomes NewEdit and
-    ''' NormalLine becomes Edited. Rows in any other state keep that state but still get the change
+    ''' NoEdit becomes Edited. Rows in any other state keep that state but still get the change
     ''' flag.
     ''' </summary>
     Public Function fncEditModeSet(ByVal LineNo As Integer) As Boolean
@@ -841,7 +841,7 @@ Public Class PubClass
             Select Case CInt(DataSets.GridTable.Rows(LineNo).Item(Systems.EditField))
                 Case LineEditMode.NewLine
                     DataSets.GridTable.Rows(LineNo).Item(Systems.EditField) = LineEditMode.NewEdit
-                Case LineEditMode.NormalLine
+                Case LineEditMode.NoEdit
                     DataSets.GridTable.Rows(LineNo).Item(Systems.EditField) = LineEditMode.Edited
             End Select
         End If
@@ -1149,17 +1149,17 @@ Public Class PubClass
     End Function
     ''' <summary>
     ''' True when the row's edit state is enabled in Filters. Deleted rows carry the negated state:
-    ''' -NormalLine is checked against NormalDel and -Edited against NewDel. Any other value returns
+    ''' -NoEdit is checked against NormalDel and -Edited against NewDel. Any other value returns
     ''' False.
     ''' </summary>
     Public Function fncRecordFilterCheck(ByVal RecordLine As Integer) As Boolean
         Dim Ret As Boolean = False
         Select Case CInt(DataSets.GridTable.Rows(RecordLine).Item(Systems.EditField))
-            Case LineEditMode.NormalLine
+            Case LineEditMode.NoEdit
                 If Filters.NormalLine = True Then Ret = True
             Case LineEditMode.Edited
                 If Filters.NormalEdit = True Then Ret = True
-            Case -LineEditMode.NormalLine
+            Case -LineEditMode.NoEdit
                 If Filters.NormalDel = True Then Ret = True
             Case LineEditMode.NewLine
                 If Filters.NewLine = True Then Ret = True

@@ -509,7 +509,7 @@ Public Class TextBoxCommon
             If IsDate(Value) Then
                 Me.DateValues.DateYear = Year(CDate(Value))
                 Me.DateValues.DateMonth = Month(CDate(Value))
-                Me.DateValues.DateDay = Day(CDate(Value))
+                Me.DateValues.DateDay = DateAndTime.Day(CDate(Value))
                 Me.DateValues.DateHour = Hour(CDate(Value))
                 Me.DateValues.DateMinute = Minute(CDate(Value))
                 Me.DateValues.DateSecond = Second(CDate(Value))
@@ -519,7 +519,7 @@ Public Class TextBoxCommon
             If IsDate(Value) Then
                 Me.DateValues.DateYear = Year(CDate(Value))
                 Me.DateValues.DateMonth = Month(CDate(Value))
-                Me.DateValues.DateDay = Day(CDate(Value))
+                Me.DateValues.DateDay = DateAndTime.Day(CDate(Value))
                 Me.DateValues.DateHour = Hour(CDate(Value))
                 Me.DateValues.DateMinute = Minute(CDate(Value))
                 Me.DateValues.DateSecond = Second(CDate(Value))
@@ -1962,13 +1962,13 @@ Public Class TextBoxCommon
                     strReturnVal = strReturnVal & strText
                 ElseIf (objValue = "d") Then
                     '           日
-                    strText = Trim(Str(Day(DateValue)))
+                    strText = Trim(Str(DateAndTime.Day(DateValue)))
                     strText = Right("00" & strText, 2)
                     If Me.nFormat.NumWide Then strText = StrConv(strText, vbWide)
                     strReturnVal = strReturnVal & strText
                 ElseIf (objValue = "D") Then
                     '           日(１文字の場合ゼロ補正しない)
-                    strText = Trim(Str(Day(DateValue)))
+                    strText = Trim(Str(DateAndTime.Day(DateValue)))
                     strText = Right("  " & strText, 2)
                     If Me.nFormat.NumWide Then strText = StrConv(strText, vbWide)
                     strReturnVal = strReturnVal & strText

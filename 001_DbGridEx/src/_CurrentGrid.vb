@@ -244,14 +244,14 @@ Public Class _CurrentGrid
         insPub.Cursors.FocusRecordNo = RecordLine
 
         'レコードがロックされていれば異常終了
-        If CInt(insPub.DataSets.GridTable(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
             ' A locked row is left as it is, and the call returns False.
             Return Nothing
         End If
 
         '編集状態の更新処理（編集状態による処理の違いは行わない)
         Dim EditMode As LineEditMode
-        EditMode = insPub.DataSets.GridTable(RecordLine).Item(insPub.Systems.EditField)
+        EditMode = insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.EditField)
         ' Rows already marked as deleted keep their mark, and any unlisted status is treated as a
         ' saved row.
         If EditMode = LineEditMode.Deleted Then
@@ -269,10 +269,10 @@ Public Class _CurrentGrid
         Else
             EditMode = LineEditMode.Deleted
         End If
-        insPub.DataSets.GridTable(RecordLine).Item(insPub.Systems.EditField) = EditMode
+        insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.EditField) = EditMode
 
         '変更フラグのセット
-        insPub.DataSets.GridTable(RecordLine).Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged
+        insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged
 
         RtnVal = True
         Return RtnVal
@@ -344,23 +344,23 @@ Public Class _CurrentGrid
 
         ' The table is read by ColumnName itself, so the grid column name must also be a table
         ' column name.
-        If IsDBNull(insPub.DataSets.GridTable(RecordLine).Item(ColumnName)) Then
+        If IsDBNull(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName)) Then
             IsDay = False
             Exit Function
         End If
-        If IsDate(CStr(insPub.DataSets.GridTable(RecordLine).Item(ColumnName))) = True Then
+        If IsDate(CStr(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName))) = True Then
             IsDay = True
             If insPub.Columns(ColumnIndex).Type = ColumnType.DateTimeType Then
-                If IsDate(CStr(insPub.DataSets.GridTable(RecordLine).Item(ColumnName))) = True Then
-                    If CDate(insPub.DataSets.GridTable(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
+                If IsDate(CStr(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName))) = True Then
+                    If CDate(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
                         IsDay = False
                     End If
                 Else
                     IsDay = False
                 End If
             ElseIf insPub.Columns(ColumnIndex).Type = ColumnType.DateType Then
-                If IsDate(CStr(insPub.DataSets.GridTable(RecordLine).Item(ColumnName))) = True Then
-                    If CDate(insPub.DataSets.GridTable(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
+                If IsDate(CStr(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName))) = True Then
+                    If CDate(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
                         IsDay = False
                     End If
                 Else
@@ -398,21 +398,21 @@ Public Class _CurrentGrid
         RecordLine = insPub.fncGridLineToRecordLine(insPub.Cursors.FocusY)
         insPub.Cursors.FocusRecordNo = RecordLine
 
-        If IsDBNull(insPub.DataSets.GridTable(RecordLine).Item(ColumnName)) Then
+        If IsDBNull(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName)) Then
             IsNull = True
         Else
             IsNull = False
             If insPub.Columns(ColumnIndex).Type = ColumnType.DateTimeType Then
-                If IsDate(CStr(insPub.DataSets.GridTable(RecordLine).Item(ColumnName))) = True Then
-                    If CDate(insPub.DataSets.GridTable(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
+                If IsDate(CStr(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName))) = True Then
+                    If CDate(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
                         IsNull = True
                     End If
                 Else
                     IsNull = True
                 End If
             ElseIf insPub.Columns(ColumnIndex).Type = ColumnType.DateType Then
-                If IsDate(CStr(insPub.DataSets.GridTable(RecordLine).Item(ColumnName))) = True Then
-                    If CDate(insPub.DataSets.GridTable(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
+                If IsDate(CStr(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName))) = True Then
+                    If CDate(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName)) < CDate("0001/1/2") Then
                         IsNull = True
                     End If
                 Else

@@ -197,8 +197,8 @@ Public Property ForeMinusColor() As System.Drawing.Color
                 Return (DispFlg)
             End If
             For X = insPub.Cursors.FocusX + 1 To insPub.Systems.ColumnCount - 1
-                If (insPub.Columns.Item(X).EditType = CellEdit.EditMode) Or _
-                            (insPub.Columns.Item(X).EditType = CellEdit.ReadOnlyMode) Then
+                If (insPub.Columns(X).EditType = CellEdit.EditMode) Or _
+                            (insPub.Columns(X).EditType = CellEdit.ReadOnlyMode) Then
                     '編集行かReadOnly行か？
                     DispFlg = False
                     Exit For
@@ -372,7 +372,7 @@ Public Property SelectLineForeColor() As System.Drawing.Color
         ' The colour is written to the record, not to the display line, so it stays with the row
         ' after sorting.
         Record = insPub.fncGridLineToRecordLine(GridLine)
-        ColorColumn = insPub.Columns.Item(Column).ColorColumnNameBack
+        ColorColumn = insPub.Columns(Column).ColorColumnNameBack
         If IsDBNull(ColorValue) Then
             insPub.DataSets.GridTable.Rows.Item(Record)(ColorColumn) = ""
         Else
@@ -418,7 +418,7 @@ Public Property SelectLineForeColor() As System.Drawing.Color
             Return (False)
         End If
         Record = insPub.fncGridLineToRecordLine(GridLine)
-        ColorColumn = insPub.Columns.Item(Column).ColorColumnNameFore
+        ColorColumn = insPub.Columns(Column).ColorColumnNameFore
         If IsDBNull(ColorValue) Then
             insPub.DataSets.GridTable.Rows.Item(Record)(ColorColumn) = ""
         Else
@@ -491,13 +491,13 @@ Public Property SelectLineForeColor() As System.Drawing.Color
         ' Grid_RecordNo and Grid_GridNo are read at the same index I: one gives the record to
         ' test, the other the display line to report.
         For I = 0 To insPub.fncGetGridRecordNo() - 1
-            Record = insPub.Jobs.Grid_RecordNo.Item(I)
+            Record = insPub.Jobs.Grid_RecordNo(I)
             If IsDBNull(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             Else
                 If "" = Trim(CStr(insPub.DataSets.GridTable.Rows(Record)(ColumnName))) Then
-                    Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                    Rtn = insPub.Jobs.Grid_GridNo(I)
                     Exit For
                 End If
             End If
@@ -528,15 +528,15 @@ Public Property SelectLineForeColor() As System.Drawing.Color
             Return (-1)
         End If
         For I = 0 To insPub.fncGetGridRecordNo() - 1
-            Record = insPub.Jobs.Grid_RecordNo.Item(I)
+            Record = insPub.Jobs.Grid_RecordNo(I)
             If IsDBNull(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             ElseIf Not IsDate(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             ElseIf CDate(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) = CDate("0001/01/01") Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             End If
         Next
@@ -572,14 +572,14 @@ Public Property SelectLineForeColor() As System.Drawing.Color
         End If
         Dim RecordCount As Integer = insPub.fncGetGridRecordNo()
         For I = 0 To RecordCount - 1
-            Record1 = insPub.Jobs.Grid_RecordNo.Item(I)
+            Record1 = insPub.Jobs.Grid_RecordNo(I)
             If Not IsDBNull(insPub.DataSets.GridTable.Rows(Record1)(ColumnName)) Then
                 Temp = CLng(insPub.DataSets.GridTable.Rows(Record1)(ColumnName))
                 For J = I + 1 To RecordCount - 1 'Ｉ＋１行目から最終行まで
-                    Record2 = insPub.Jobs.Grid_RecordNo.Item(J)
+                    Record2 = insPub.Jobs.Grid_RecordNo(J)
                     If Not IsDBNull(insPub.DataSets.GridTable.Rows(Record2)(ColumnName)) Then
                         If Temp = CLng(insPub.DataSets.GridTable.Rows(Record2)(ColumnName)) Then
-                            Rtn = insPub.Jobs.Grid_GridNo.Item(J)
+                            Rtn = insPub.Jobs.Grid_GridNo(J)
                             ' The GoTo leaves both loops at once on the first match.
                             GoTo DuplicateEND
                         End If
@@ -613,9 +613,9 @@ DuplicateEND:
             Return (-1)
         End If
         For I = 0 To insPub.fncGetGridRecordNo() - 1
-            Record = insPub.Jobs.Grid_RecordNo.Item(I)
+            Record = insPub.Jobs.Grid_RecordNo(I)
             If IsDBNull(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             End If
         Next
@@ -645,12 +645,12 @@ DuplicateEND:
             Return (-1)
         End If
         For I = 0 To insPub.fncGetGridRecordNo() - 1
-            Record = insPub.Jobs.Grid_RecordNo.Item(I)
+            Record = insPub.Jobs.Grid_RecordNo(I)
             If IsDBNull(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             ElseIf 0 = CDec(insPub.DataSets.GridTable.Rows(Record)(ColumnName)) Then
-                Rtn = insPub.Jobs.Grid_GridNo.Item(I)
+                Rtn = insPub.Jobs.Grid_GridNo(I)
                 Exit For
             End If
         Next
@@ -681,8 +681,8 @@ DuplicateEND:
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, "Grid.ComboFilter", ColumnName, 0)
             Return (Rtn)
         Else
-            If insPub.Columns.Item(Column).Type = ColumnType.DropDown Or _
-                                insPub.Columns.Item(Column).Type = ColumnType.DropDownList Then
+            If insPub.Columns(Column).Type = ColumnType.DropDown Or _
+                                insPub.Columns(Column).Type = ColumnType.DropDownList Then
             Else
                 insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Combo_NotDropDown, "Grid.ComboFilter", _
                                                 ColumnName, 0)
@@ -698,7 +698,7 @@ DuplicateEND:
         End If
         Record = insPub.fncGridLineToRecordLine(GridLine)
 
-        FilterColumn = insPub.Columns.Item(Column).ComboFilterColumnName
+        FilterColumn = insPub.Columns(Column).ComboFilterColumnName
         ' Read before the write, so the caller gets the previous value.
         Rtn = insPub.DataSets.GridTable.Rows.Item(Record)(FilterColumn)
 
@@ -734,8 +734,8 @@ DuplicateEND:
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, "Grid.ComboOption", ColumnName, 0)
             Return (Rtn)
         Else
-            If insPub.Columns.Item(Column).Type = ColumnType.DropDown Or _
-                                insPub.Columns.Item(Column).Type = ColumnType.DropDownList Then
+            If insPub.Columns(Column).Type = ColumnType.DropDown Or _
+                                insPub.Columns(Column).Type = ColumnType.DropDownList Then
             Else
                 insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Combo_NotDropDown, "Grid.ComboOption", _
                                                 ColumnName, 0)
@@ -750,7 +750,7 @@ DuplicateEND:
             Return (0)
         End If
         Record = insPub.fncGridLineToRecordLine(GridLine)
-        OptionColumn = insPub.Columns.Item(Column).ComboOptionColumnName
+        OptionColumn = insPub.Columns(Column).ComboOptionColumnName
         If IsDBNull(insPub.DataSets.GridTable.Rows.Item(Record)(OptionColumn)) Then
             Rtn = 0
         Else
@@ -810,7 +810,7 @@ DuplicateEND:
 
         ' A FindValue that does not convert to the column's type throws here instead of recording
         ' an error.
-        Select Case insPub.Columns.Item(Column1).Type
+        Select Case insPub.Columns(Column1).Type
             Case ColumnType.ButtonType
                 CompString = Trim(CStr(FindValue))
             Case ColumnType.CheckBoxType
@@ -840,7 +840,7 @@ DuplicateEND:
             If (SwLine = LineEditMode.Deleted) Or _
                 (SwLine = LineEditMode.DeletedNewLine) Then
             Else
-                Select Case insPub.Columns.Item(Column1).Type
+                Select Case insPub.Columns(Column1).Type
                     Case ColumnType.ButtonType
 
                         If CompString = Trim(CStr(insPub.DataSets.GridTable.Rows.Item(sw).Item(FindColumn))) Then
@@ -989,7 +989,7 @@ FINDEND:
         If Not (IsDBNull(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
             If (IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)))) Then
                 Rtn = True
-                If insPub.Columns.Item(Column).Type = ColumnType.DateTimeType Then
+                If insPub.Columns(Column).Type = ColumnType.DateTimeType Then
                     If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                         If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                             Rtn = False
@@ -997,7 +997,7 @@ FINDEND:
                     Else
                         Rtn = False
                     End If
-                ElseIf insPub.Columns.Item(Column).Type = ColumnType.DateType Then
+                ElseIf insPub.Columns(Column).Type = ColumnType.DateType Then
                     If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                         If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                             Rtn = False
@@ -1048,7 +1048,7 @@ FINDEND:
             Rtn = True
         Else
             Rtn = False
-            If insPub.Columns.Item(Column).Type = ColumnType.DateTimeType Then
+            If insPub.Columns(Column).Type = ColumnType.DateTimeType Then
                 If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                     If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                         Rtn = True
@@ -1056,7 +1056,7 @@ FINDEND:
                 Else
                     Rtn = True
                 End If
-            ElseIf insPub.Columns.Item(Column).Type = ColumnType.DateType Then
+            ElseIf insPub.Columns(Column).Type = ColumnType.DateType Then
                 If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                     If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                         Rtn = True
@@ -1085,7 +1085,7 @@ FINDEND:
         End If
         insPub.ErrorNo = Message.ErrorCodes.No_Error
         If (0 <= LineNo) And (LineNo < insPub.Sizes.Line) Then
-            insPub.Heights.LineHeight.Item(LineNo) = Height
+            insPub.Heights.LineHeight(LineNo) = Height
         Else
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Design_LineRangeOver, _
                                     "Grid.LineHeight", "", LineNo)
@@ -1197,8 +1197,8 @@ FINDEND:
         Else
             ColumnNo = insPub.fncColumnNameToNo(ColumnName, False)
             If (0 <= ColumnNo) Then
-                If (insPub.Columns.Item(ColumnNo).EditType = CellEdit.EditMode) Or _
-                            (insPub.Columns.Item(ColumnNo).EditType = CellEdit.ReadOnlyMode) Then
+                If (insPub.Columns(ColumnNo).EditType = CellEdit.EditMode) Or _
+                            (insPub.Columns(ColumnNo).EditType = CellEdit.ReadOnlyMode) Then
                     insPub.fncCellMove(ColumnNo, GridLineNo)
                 End If
             End If
@@ -1425,7 +1425,7 @@ FINDEND:
         If Not (IsDBNull(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
             If (IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)))) Then
                 Rtn = True
-                If insPub.Columns.Item(Column).Type = ColumnType.DateTimeType Then
+                If insPub.Columns(Column).Type = ColumnType.DateTimeType Then
                     If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                         If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                             Rtn = False
@@ -1433,7 +1433,7 @@ FINDEND:
                     Else
                         Rtn = False
                     End If
-                ElseIf insPub.Columns.Item(Column).Type = ColumnType.DateType Then
+                ElseIf insPub.Columns(Column).Type = ColumnType.DateType Then
                     If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                         If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                             Rtn = False
@@ -1480,7 +1480,7 @@ FINDEND:
             Rtn = True
         Else
             Rtn = False
-            If insPub.Columns.Item(Column).Type = ColumnType.DateTimeType Then
+            If insPub.Columns(Column).Type = ColumnType.DateTimeType Then
                 If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                     If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                         Rtn = True
@@ -1488,7 +1488,7 @@ FINDEND:
                 Else
                     Rtn = True
                 End If
-            ElseIf insPub.Columns.Item(Column).Type = ColumnType.DateType Then
+            ElseIf insPub.Columns(Column).Type = ColumnType.DateType Then
                 If IsDate(CStr(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName))) Then
                     If CDate(insPub.DataSets.GridTable.Rows.Item(Record)(ColumnName)) < CDate("0001/1/2") Then
                         Rtn = True
@@ -1558,8 +1558,8 @@ FINDEND:
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, "Grid.CurrentComboFilter", ColumnName, 0)
             Return (Rtn)
         Else
-            If insPub.Columns.Item(Column).Type = ColumnType.DropDown Or _
-                                insPub.Columns.Item(Column).Type = ColumnType.DropDownList Then
+            If insPub.Columns(Column).Type = ColumnType.DropDown Or _
+                                insPub.Columns(Column).Type = ColumnType.DropDownList Then
             Else
                 insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Combo_NotDropDown, "Grid.CurrentComboFilter", _
                                                 ColumnName, 0)
@@ -1570,7 +1570,7 @@ FINDEND:
         insPub.Cursors.FocusY = insPub.Controls.DGV.CurrentCellAddress.Y
         Record = insPub.fncGridLineToRecordLine(insPub.Cursors.FocusY)
         insPub.Cursors.FocusRecordNo = Record
-        FilterColumn = insPub.Columns.Item(Column).ComboFilterColumnName
+        FilterColumn = insPub.Columns(Column).ComboFilterColumnName
         Rtn = insPub.DataSets.GridTable.Rows.Item(Record)(FilterColumn)
         Rtn = insPub.fncNullCheck(Column, Rtn)
         If Not IsNothing(SetValue) Then

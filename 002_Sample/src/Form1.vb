@@ -126,7 +126,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "現代文")
         DbGridEx1.Record.AddData("tani", 5)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -136,7 +136,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "数学Ⅰ")
         DbGridEx1.Record.AddData("tani", 4)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -146,7 +146,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "化学")
         DbGridEx1.Record.AddData("tani", 3)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -156,7 +156,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "地理")
         DbGridEx1.Record.AddData("tani", 3)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -166,7 +166,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "英語Ⅰ")
         DbGridEx1.Record.AddData("tani", 4)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -176,7 +176,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "体育")
         DbGridEx1.Record.AddData("tani", 3)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -188,7 +188,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "書道")
         DbGridEx1.Record.AddData("tani", 2)
         DbGridEx1.Record.AddData("sentaku", 1)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -198,7 +198,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "音楽")
         DbGridEx1.Record.AddData("tani", 2)
         DbGridEx1.Record.AddData("sentaku", 1)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -208,7 +208,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "美術")
         DbGridEx1.Record.AddData("tani", 2)
         DbGridEx1.Record.AddData("sentaku", 1)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -218,7 +218,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "基礎家庭科")
         DbGridEx1.Record.AddData("tani", 2)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
 
         DbGridEx1.Record.AddNew()
         DbGridEx1.Record.AddData("gakunen", 1)
@@ -228,7 +228,7 @@ Public Class Form1
         DbGridEx1.Record.AddData("kamoku", "基礎コンピューター")
         DbGridEx1.Record.AddData("tani", 3)
         DbGridEx1.Record.AddData("sentaku", 0)
-        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.Add)
+        DbGridEx1.Record.AddUpdate(DbGridEx.LineEditMode.NewLine)
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
@@ -238,7 +238,7 @@ Public Class Form1
         ' 11".
         Debug.Print("レコード行数 =" & Str(DbGridEx1.Record.Count))
         ' The filter is set before MoveFirst, so the walk starts under this filter.
-        DbGridEx1.Record.StatusFilter(DbGridEx.LineStatus.All_Read)
+        DbGridEx1.Record.StatusFilter(DbGridEx.LineStatus.AllLine)
 
         DbGridEx1.Record.MoveFirst()
         ' The loop ends only when MoveNext reaches EOF. Removing MoveNext would loop forever on
@@ -256,7 +256,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        DbGridEx1.Record.StatusFilter(DbGridEx.LineStatus.All_Read)
+        DbGridEx1.Record.StatusFilter(DbGridEx.LineStatus.AllLine)
         DbGridEx1.Record.MoveFirst()
         While DbGridEx1.Record.EOF = False
             ' This reads whichever row the Record cursor is on, so it must run before MoveNext.
