@@ -724,6 +724,49 @@ Public Class PubClass
         Return True
     End Function
     ''' <summary>
+    ''' True when the cell takes no input: its column is not EditMode, its grid cell is ReadOnly, or
+    ''' the line's LockField holds 1.
+    ''' </summary>
+    Public Function fncCellReadOnly(ByVal ColumnNo As Integer, ByVal DispLine As Integer) As Boolean
+        If Columns(ColumnNo).EditType <> CellEdit.EditMode Then Return True
+        If Controls.DGV.Item(Columns(ColumnNo).Name, DispLine).ReadOnly Then Return True
+        Return CInt(Controls.DGV.Item(Systems.LockField, DispLine).Value) = 1
+    End Function
+    ''' <summary>
+    ''' Draws a cell as the editors show it: BackColor over the cell, its right and bottom edges in
+    ''' Colors.Line, and DispString inside the margins, aligned by the column's Position, in
+    ''' ForeColor. RightSpace keeps that many pixels at the right edge free of text. Jobs.X1 to Y2
+    ''' hold the cell's bounds afterwards.
+    ''' </summary>
+    Public Function fncCellTextDraw(ByVal ColumnNo As Integer, ByVal DispLine As Integer, ByVal DispString As String, ByVal ForeColor As Color, ByVal BackColor As Color, Optional ByVal RightSpace As Integer = 0) As Boolean
+        Dim dFont As New Font(Fonts.FontName, Fonts.FontSize)
+        Dim myBrush As New SolidBrush(BackColor)
+        Dim myForeBrush As New SolidBrush(ForeColor)
+        Dim myPen As New Pen(Colors.Line, 1)
+        Dim SF As StringFormat = fncPositionFormat(Columns(ColumnNo).Position)
+        fncAriaMake(ColumnNo, DispLine, False)
+        Resources.dgvGraph.FillRectangle(myBrush, Jobs.X1, Jobs.Y1, Jobs.X2 - Jobs.X1, Jobs.Y2 - Jobs.Y1)
+        Resources.dgvGraph.DrawLine(myPen, Jobs.X1, Jobs.Y2, Jobs.X2, Jobs.Y2)
+        Resources.dgvGraph.DrawLine(myPen, Jobs.X2, Jobs.Y1, Jobs.X2, Jobs.Y2)
+        Resources.dgvGraph.DrawString(DispString, dFont, myForeBrush, New RectangleF(Jobs.X1 + Sizes.MarginX, Jobs.Y1 + Sizes.MarginY, Jobs.X2 - Jobs.X1 - 2 * Sizes.MarginX - RightSpace, Jobs.Y2 - Jobs.Y1 - 2 * Sizes.MarginY), SF)
+        SF.Dispose()
+        myPen.Dispose()
+        myForeBrush.Dispose()
+        myBrush.Dispose()
+        dFont.Dispose()
+        Return True
+    End Function
+    ''' <summary>
+    ''' Stores an editor's value in the column of a record line, marks the line through
+    ''' fncEditModeSet unless the column's ChangeFlagLock is set, and redraws the grid line.
+    ''' </summary>
+    Public Function fncCellValueSet(ByVal ColumnNo As Integer, ByVal RecordLine As Integer, ByVal DispLine As Integer, ByVal Value As Object) As Boolean
+        DataSets.GridTable.Rows(RecordLine).Item(Columns(ColumnNo).Name) = Value
+        If Columns(ColumnNo).ChangeFlagLock = False Then fncEditModeSet(RecordLine)
+        Controls.DGV.InvalidateRow(DispLine)
+        Return True
+    End Function
+    ''' <summary>
     ''' Nothing and DBNull become "". Anything else is converted to a string and trimmed.
     ''' </summary>
     Public Function fncCheckChr(ByVal CheckData As Object) As String
@@ -978,12 +1021,13 @@ Public Class PubClass
     End Function
     ''' <summary>
     ''' True when any part of this control has focus: the button if shown, the grid, the combo
-    ''' parts, the text boxes or the check box parts.
+    ''' parts, the text boxes or the check box parts. These checks run in LostFocus handlers, where
+    ''' under Mono only ContainsFocus, not Focused, already names the control taking focus.
     ''' </summary>
     Public Function fncLostFocusCheck() As Boolean
         Dim Ret As Boolean = False
         If Controls.BUTT.Visible = True Then
-            If Controls.BUTT.Focused = True Then
+            If Controls.BUTT.ContainsFocus = True Then
                 Ret = True
             End If
         End If
@@ -1005,17 +1049,17 @@ Public Class PubClass
     Public Function fncLostFocusCheckBoxCheck() As Boolean
         Dim Ret As Boolean = False
         If Controls.CHKT.Visible = True Then
-            If Controls.CHKT.Focused = True Then
+            If Controls.CHKT.ContainsFocus = True Then
                 Ret = True
             End If
         End If
         If Controls.CHKL.Visible = True Then
-            If Controls.CHKL.Focused = True Then
+            If Controls.CHKL.ContainsFocus = True Then
                 Ret = True
             End If
         End If
         If Controls.CHKB.Visible = True Then
-            If Controls.CHKB.Focused = True Then
+            If Controls.CHKB.ContainsFocus = True Then
                 Ret = True
             End If
         End If
@@ -1024,17 +1068,17 @@ Public Class PubClass
     Public Function fncLostFocusComboCheck() As Boolean
         Dim Ret As Boolean = False
         If Controls.COMT.Visible = True Then
-            If Controls.COMT.Focused = True Then
+            If Controls.COMT.ContainsFocus = True Then
                 Ret = True
             End If
         End If
         If Controls.COMB.Visible = True Then
-            If Controls.COMB.Focused = True Then
+            If Controls.COMB.ContainsFocus = True Then
                 Ret = True
             End If
         End If
         If Controls.COMG.Visible = True Then
-            If Controls.COMG.Focused = True Then
+            If Controls.COMG.ContainsFocus = True Then
                 Ret = True
             End If
         End If
@@ -1043,7 +1087,7 @@ Public Class PubClass
     Public Function fncLostFocusGridCheck() As Boolean
         Dim Ret As Boolean = False
         If Controls.DGV.Visible = True Then
-            If Controls.DGV.Focused = True Then
+            If Controls.DGV.ContainsFocus = True Then
                 Ret = True
             End If
         End If
@@ -1052,11 +1096,11 @@ Public Class PubClass
     Public Function fncLostFocusTextCheck() As Boolean
         Dim Ret As Boolean = False
         If Controls.TEXTF.Visible = True Then
-            If Controls.TEXTF.Focused = True Then
+            If Controls.TEXTF.ContainsFocus = True Then
                 Ret = True
             End If
             ' TEXTE is checked only while TEXTF is visible.
-            If Controls.TEXTE.Focused = True Then
+            If Controls.TEXTE.ContainsFocus = True Then
                 Ret = True
             End If
         End If
@@ -1146,6 +1190,18 @@ Public Class PubClass
             objRet = Nothing
         End If
         Return objRet
+    End Function
+    ''' <summary>
+    ''' StringFormat for a DispPosition: the tens digit gives the line alignment and the units digit
+    ''' the alignment, 1 near, 2 centre and 3 far. NoSet keeps the top-left default.
+    ''' </summary>
+    Public Function fncPositionFormat(ByVal Position As DispPosition) As StringFormat
+        Dim SF As New StringFormat
+        If Position <> DispPosition.NoSet Then
+            SF.LineAlignment = CType(Position \ 10 - 1, StringAlignment)
+            SF.Alignment = CType(Position Mod 10 - 1, StringAlignment)
+        End If
+        Return SF
     End Function
     ''' <summary>
     ''' True when the row's edit state is enabled in Filters. Deleted rows carry the negated state:
@@ -1253,76 +1309,78 @@ Public Class PubClass
         Return True
     End Function
     ''' <summary>
-    ''' Formats a value for display with the shared TextBoxCommonDisp. Every branch sets FormatType,
+    ''' Formats a value for display with the shared TextBoxCommonDisp, or sets up the TextCommon
+    ''' given (the editor's TextBoxCommonEdit) the same way. Every branch sets FormatType,
     ''' MinValue, MaxValue and FormatString, so nothing carries over from the column formatted
     ''' before.
     ''' </summary>
-    Public Function fnc_Text_ConvString(ByVal ColumnNo As Integer, ByVal DispObj As Object) As String
+    Public Function fnc_Text_ConvString(ByVal ColumnNo As Integer, ByVal DispObj As Object, Optional ByVal TextCommon As TextBoxCommon = Nothing) As String
         Dim vResult As String = ""
         Dim sText As String
+        If TextCommon Is Nothing Then TextCommon = TextBoxCommonDisp
         Select Case Columns(ColumnNo).Type
             Case ColumnType.DecimalType, ColumnType.LongType
-                TextBoxCommonDisp.MinValue = Columns(ColumnNo).NumValueMin
-                TextBoxCommonDisp.MaxValue = Columns(ColumnNo).NumValueMax
-                TextBoxCommonDisp.FormatString = ""
-                TextBoxCommonDisp.FormatType = TextBoxCommon.FormatMode.NumMode
+                TextCommon.MinValue = Columns(ColumnNo).NumValueMin
+                TextCommon.MaxValue = Columns(ColumnNo).NumValueMax
+                TextCommon.FormatString = ""
+                TextCommon.FormatType = TextBoxCommon.FormatMode.NumMode
             Case ColumnType.DateType
-                TextBoxCommonDisp.FormatType = TextBoxCommon.FormatMode.DateMode
-                TextBoxCommonDisp.MinValue = 0
-                TextBoxCommonDisp.MaxValue = 0
+                TextCommon.FormatType = TextBoxCommon.FormatMode.DateMode
+                TextCommon.MinValue = 0
+                TextCommon.MaxValue = 0
                 sText = Columns(ColumnNo).Format
                 If sText = "" Then
                     ' Default date format when the column gives none; likewise "y/m/d h:n:s" for
                     ' date-time and "fff-ffff" for postcodes. Phone columns use their Format as
                     ' is, even when it is empty.
-                    TextBoxCommonDisp.FormatString = "y/m/d"
+                    TextCommon.FormatString = "y/m/d"
                 Else
-                    TextBoxCommonDisp.FormatString = sText
+                    TextCommon.FormatString = sText
                 End If
             Case ColumnType.DateTimeType
-                TextBoxCommonDisp.FormatType = TextBoxCommon.FormatMode.DateTimeMode
-                TextBoxCommonDisp.MinValue = 0
-                TextBoxCommonDisp.MaxValue = 0
+                TextCommon.FormatType = TextBoxCommon.FormatMode.DateTimeMode
+                TextCommon.MinValue = 0
+                TextCommon.MaxValue = 0
                 sText = Columns(ColumnNo).Format
                 If sText = "" Then
-                    TextBoxCommonDisp.FormatString = "y/m/d h:n:s"
+                    TextCommon.FormatString = "y/m/d h:n:s"
                 Else
-                    TextBoxCommonDisp.FormatString = sText
+                    TextCommon.FormatString = sText
                 End If
             Case ColumnType.PostNoType
-                TextBoxCommonDisp.FormatType = TextBoxCommon.FormatMode.PostMode
-                TextBoxCommonDisp.MinValue = 0
-                TextBoxCommonDisp.MaxValue = 0
+                TextCommon.FormatType = TextBoxCommon.FormatMode.PostMode
+                TextCommon.MinValue = 0
+                TextCommon.MaxValue = 0
                 sText = Columns(ColumnNo).Format
                 If sText = "" Then
-                    TextBoxCommonDisp.FormatString = "fff-ffff"
+                    TextCommon.FormatString = "fff-ffff"
                 Else
-                    TextBoxCommonDisp.FormatString = sText
+                    TextCommon.FormatString = sText
                 End If
             Case ColumnType.TelNoType
-                TextBoxCommonDisp.FormatType = TextBoxCommon.FormatMode.TelMode
-                TextBoxCommonDisp.MinValue = 0
-                TextBoxCommonDisp.MaxValue = 0
-                TextBoxCommonDisp.FormatString = Columns(ColumnNo).Format
+                TextCommon.FormatType = TextBoxCommon.FormatMode.TelMode
+                TextCommon.MinValue = 0
+                TextCommon.MaxValue = 0
+                TextCommon.FormatString = Columns(ColumnNo).Format
             Case Else
-                TextBoxCommonDisp.FormatType = TextBoxCommon.FormatMode.StringMode
-                TextBoxCommonDisp.MinValue = 0
-                TextBoxCommonDisp.MaxValue = 0
-                TextBoxCommonDisp.FormatString = ""
+                TextCommon.FormatType = TextBoxCommon.FormatMode.StringMode
+                TextCommon.MinValue = 0
+                TextCommon.MaxValue = 0
+                TextCommon.FormatString = ""
         End Select
         ' These apply to every column type, so they also overwrite what the previous column left
         ' behind.
-        TextBoxCommonDisp.Comma = Columns(ColumnNo).NumComma
-        TextBoxCommonDisp.DecimalDigit = Columns(ColumnNo).NumDigit
-        TextBoxCommonDisp.ZeroDisp = Columns(ColumnNo).NumZero
-        TextBoxCommonDisp.ZeroToSpace = Columns(ColumnNo).NumZeroToSpace
-        TextBoxCommonDisp.Highlight = Columns(ColumnNo).Highlight
-        TextBoxCommonDisp.NullChar = Columns(ColumnNo).NullChar
-        TextBoxCommonDisp.NumWide = Columns(ColumnNo).NumWide
-        TextBoxCommonDisp.MaxLength = Columns(ColumnNo).Length
+        TextCommon.Comma = Columns(ColumnNo).NumComma
+        TextCommon.DecimalDigit = Columns(ColumnNo).NumDigit
+        TextCommon.ZeroDisp = Columns(ColumnNo).NumZero
+        TextCommon.ZeroToSpace = Columns(ColumnNo).NumZeroToSpace
+        TextCommon.Highlight = Columns(ColumnNo).Highlight
+        TextCommon.NullChar = Columns(ColumnNo).NullChar
+        TextCommon.NumWide = Columns(ColumnNo).NumWide
+        TextCommon.MaxLength = Columns(ColumnNo).Length
         ' Length is taken as a byte count, not a character count.
-        TextBoxCommonDisp.MaxLengthByteMode = TextBoxCommon.LengthType.ByteMode
-        vResult = TextBoxCommonDisp.ValueSet(Controls.TEXTE, DispObj, False)
+        TextCommon.MaxLengthByteMode = TextBoxCommon.LengthType.ByteMode
+        vResult = TextCommon.ValueSet(Controls.TEXTE, DispObj, False)
         Return vResult
     End Function
     ''' <summary>
