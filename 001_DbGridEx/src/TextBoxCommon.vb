@@ -691,6 +691,7 @@ Public Class TextBoxCommon
         Me.EventKeys.DownKey = False
         Me.EventKeys.RightKey = False
         Me.EventKeys.LeftKey = False
+        Me.EventKeys.Tab = False
 
         ' Kept for the caret timer, which has no box argument.
         Me.cntText = TextB
@@ -744,6 +745,7 @@ Public Class TextBoxCommon
             bitPageUp = True
         ElseIf (e.KeyCode = Keys.Tab) Then
             bitPageUp = True
+            Me.EventKeys.Tab = True
         End If
 
         If (bitPageUp) Then

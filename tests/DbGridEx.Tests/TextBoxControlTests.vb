@@ -1,0 +1,76 @@
+''' <summary>
+''' Text and number cells of the sample: 科目 (kamoku, text) and 単位 (tani, number).
+''' </summary>
+Public Class TextBoxControlTests
+    Implements IDisposable
+
+    Private ReadOnly F As Global.Sample.Form1 = Open()
+    Private ReadOnly Events As New List(Of String)
+
+    Public Sub New()
+        AddHandler Grid(F).CellValueChange, Sub(C, G, R) Events.Add("CellValueChange " & C)
+        AddHandler Grid(F).CellEndEdit, Sub(C, G, R) Events.Add("CellEndEdit " & C & " " & G)
+        AddHandler Grid(F).AddressChange, Sub(C, G, R) Events.Add("AddressChange " & C & " " & G)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        F.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AnEditIsStoredAndMarksTheRow()
+        MoveTo(F, "kamoku", 0)
+        Assert.Equal("現代文", Part(F, "_TextE").Text)
+        Type("koten")
+        Keys(Enter)
+        Assert.Equal({"CellValueChange kamoku", "CellEndEdit kamoku 0", "AddressChange tani 0"}, Events.Where(Function(E) Not E.StartsWith("AddressChange kamoku")).Distinct())
+        Assert.Equal("koten", Grid(F).Record.Value("kamoku", 0))
+        Assert.Equal(Global.DbGridEx.LineEditMode.NewEdit, Grid(F).Record.Status(0))
+        Assert.True(Grid(F).Status.Changed(0))
+        Assert.False(Grid(F).Status.Changed(1))
+    End Sub
+
+    <Fact>
+    Public Sub EnterTabAndArrowsMoveTheCursorWithOneCellEndEdit()
+        MoveTo(F, "kamoku", 0)
+        Type("x")
+        Keys(Tab)
+        Keys(Down)
+        Keys(Up)
+        Keys(Left)
+        Keys(Enter)
+        Assert.Equal({"AddressChange kamoku 0", "CellEndEdit kamoku 0", "AddressChange tani 0", "AddressChange tani 1",
+                      "AddressChange tani 0", "AddressChange kamoku 0", "AddressChange tani 0"},
+                     Events.Where(Function(E) Not E.StartsWith("CellValueChange")))
+        Assert.Equal("x", Grid(F).Record.Value("kamoku", 0))
+        Assert.Equal(5L, Grid(F).Record.Value("tani", 0))
+    End Sub
+
+    <Fact>
+    Public Sub ALockedRowAndAReadOnlyCellKeepTheirValue()
+        Grid(F).Record.Lock(0, True)
+        Grid(F).Grid.CellReadOnly("kamoku", 1, True)
+        For Line = 0 To 1
+            MoveTo(F, "kamoku", Line)
+            Type("zz")
+            Keys(Enter)
+        Next
+        Assert.Equal("現代文", Grid(F).Record.Value("kamoku", 0))
+        Assert.Equal("数学Ⅰ", Grid(F).Record.Value("kamoku", 1))
+        Assert.False(Grid(F).Status.Changed(0) Or Grid(F).Status.Changed(1))
+    End Sub
+
+    <Fact>
+    Public Sub ANumberTakesDigitsOnlyAndNothingOverValueMax()
+        MoveTo(F, "tani", 0)
+        Type("a1")
+        Keys(Enter)
+        Assert.Equal(1L, Grid(F).Record.Value("tani", 0))
+        Grid(F).Grid.Column.ValueMax("tani", 10)
+        MoveTo(F, "tani", 1)
+        Type("99")
+        Dim Boxes = MessageBoxes(Sub() Keys(Enter))
+        Assert.NotEmpty(Boxes)
+        Assert.Equal(4L, Grid(F).Record.Value("tani", 1))
+    End Sub
+End Class
