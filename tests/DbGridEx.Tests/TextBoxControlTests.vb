@@ -47,14 +47,15 @@ Public Class TextBoxControlTests
     End Sub
 
     <Fact>
-    Public Sub ALockedRowAndAReadOnlyCellKeepTheirValue()
+    Public Sub ALockedRowAndAReadOnlyColumnKeepTheirValue()
         Grid(F).Record.Lock(0, True)
-        Grid(F).Grid.CellReadOnly("kamoku", 1, True)
-        For Line = 0 To 1
-            MoveTo(F, "kamoku", Line)
-            Type("zz")
-            Keys(Enter)
-        Next
+        MoveTo(F, "kamoku", 0)
+        Type("zz")
+        Keys(Enter)
+        Grid(F).Grid.Column.EditMode("kamoku", Global.DbGridEx.CellEdit.ReadOnlyMode)
+        MoveTo(F, "kamoku", 1)
+        Type("zz")
+        Keys(Enter)
         Assert.Equal("現代文", Grid(F).Record.Value("kamoku", 0))
         Assert.Equal("数学Ⅰ", Grid(F).Record.Value("kamoku", 1))
         Assert.False(Grid(F).Status.Changed(0) Or Grid(F).Status.Changed(1))
