@@ -45,6 +45,25 @@ Public Module SampleRun
         Return f
     End Function
 
+    ''' <summary>
+    ''' Shows a form of the test's own with a grid set up as Form1 sets up its own: Init, the
+    ''' settings Setup makes, then CreateGrid.
+    ''' </summary>
+    Public Function OpenGrid(ByVal Setup As Action(Of Global.DbGridEx.DbGridEx)) As Form
+        Dim f As New Form With {.ClientSize = New Size(660, 500)}
+        Dim g As New Global.DbGridEx.DbGridEx With {.Name = "DbGridEx1", .Location = New Point(10, 10), .Size = New Size(600, 400)}
+        f.Controls.Add(g)
+        f.Show()
+        g.Init(f)
+        Setup(g)
+        g.CreateGrid()
+        Pump(100)
+        XSetInputFocus(XDisplay, f.Handle, 2, IntPtr.Zero)
+        XFlush(XDisplay)
+        Pump(100)
+        Return f
+    End Function
+
     Public Function Grid(ByVal f As Form) As Global.DbGridEx.DbGridEx
         Return CType(f.Controls("DbGridEx1"), Global.DbGridEx.DbGridEx)
     End Function
@@ -116,6 +135,31 @@ Public Module SampleRun
     End Sub
 
     ''' <summary>
+    ''' The bounds of a text cell in the grid, as the text editor takes them.
+    ''' </summary>
+    Public Function CellArea(ByVal f As Form, ByVal ColumnName As String, ByVal GridLine As Integer) As Rectangle
+        MoveTo(f, ColumnName, GridLine)
+        Return Part(f, "_TextF").Bounds
+    End Function
+
+    ''' <summary>
+    ''' The colours on the screen in an area of a control, as ARGB values, the most frequent first.
+    ''' </summary>
+    Public Function ScreenColors(ByVal Target As Control, ByVal Area As Rectangle) As List(Of Integer)
+        Dim Shot As New Bitmap(Area.Width, Area.Height)
+        Using G As Graphics = Graphics.FromImage(Shot)
+            G.CopyFromScreen(Target.PointToScreen(Area.Location), Point.Empty, Area.Size)
+        End Using
+        Dim Pixels As New List(Of Integer)
+        For X As Integer = 0 To Area.Width - 1
+            For Y As Integer = 0 To Area.Height - 1
+                Pixels.Add(Shot.GetPixel(X, Y).ToArgb())
+            Next
+        Next
+        Return (From C In Pixels Group By C Into N = Count() Order By N Descending Select C).ToList()
+    End Function
+
+    ''' <summary>
     ''' The lines Debug.Print writes while the action runs.
     ''' </summary>
     Public Function DebugLines(ByVal Action As Action) As String()
@@ -132,7 +176,7 @@ Public Module SampleRun
 
     ''' <summary>
     ''' Runs an action that may open a library message box, closes each box it opens and returns
-    ''' their texts.
+    ''' their titles.
     ''' </summary>
     Public Function MessageBoxes(ByVal Action As Action) As List(Of String)
         Dim Seen As New List(Of String)
@@ -140,7 +184,7 @@ Public Module SampleRun
         AddHandler Closer.Tick, Sub()
                                     For Each Box As Form In Application.OpenForms
                                         If Box.GetType().Name.Contains("MessageBox") Then
-                                            Seen.Add(String.Join(" ", From C As Control In Box.Controls Select C.Text))
+                                            Seen.Add(Box.Text)
                                             Box.Close()
                                             Exit For
                                         End If
