@@ -1,0 +1,82 @@
+Imports DbGridEx
+
+''' <summary>
+''' Button cells, CellFocus, moving between editable cells, DoubleClick on Enter and RowChange.
+''' </summary>
+Public Class NavigationTests
+
+    <Fact>
+    Public Sub AButtonCellShowsItsCaptionAndAPressRaisesButtonClick()
+        Dim F As Form = OpenGrid(Sub(G)
+                                     G.Grid.Column.Add("name", "名前", ColumnType.StringType, 100, 10)
+                                     G.Grid.Column.Add("btn", "操作", ColumnType.ButtonType, 100, 10)
+                                 End Sub)
+        Dim Clicks As New List(Of String)
+        AddHandler Grid(F).ButtonClick, Sub(C, G, R) Clicks.Add(C & " " & G & " " & R)
+        Try
+            For Line = 0 To 1
+                Grid(F).Record.AddNew()
+                Grid(F).Record.AddData("btn", "押す" & Line)
+                Grid(F).Record.AddUpdate(LineEditMode.NewLine)
+            Next
+            MoveTo(F, "btn", 1)
+            Dim Button As Control = Part(F, "_Button")
+            Assert.Equal("押す1", Button.Text)
+            Dim Cell As Rectangle = Button.Bounds
+            Click(Button, 5, 5)
+            MoveTo(F, "name", 1)
+            Assert.Contains(SystemColors.ControlText.ToArgb(), ScreenColors(Grid(F), Cell))
+            Click(Grid(F), Cell.X + Cell.Width \ 2, Cell.Y + Cell.Height \ 2)
+            Assert.Equal({"btn 1 1", "btn 1 1"}, Clicks)
+        Finally
+            F.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CellFocusEnterAndLastCellFollowTheEditableCells()
+        Dim F As Global.Sample.Form1 = Open()
+        Dim Events As New List(Of String)
+        AddHandler Grid(F).AddressChange, Sub(C, G, R) Events.Add("AddressChange " & C & " " & G)
+        AddHandler Grid(F).LastCell, Sub(C, G, R) Events.Add("LastCell " & C & " " & G)
+        AddHandler Grid(F).RowChange, Sub(G) Events.Add("RowChange " & G)
+        Try
+            Grid(F).Grid.Column.EditMode("kamoku", CellEdit.ReadOnlyMode)
+            Assert.True(Grid(F).CellFocus())
+            Pump(250)
+            Keys(Enter)
+            Keys(Enter)
+            MoveTo(F, "memo", 10)
+            Keys(Enter)
+            Assert.Equal({"AddressChange gakunen 0", "AddressChange kyouka 0", "AddressChange tani 0",
+                          "AddressChange memo 10", "RowChange 10", "LastCell memo 10"},
+                         Events.Where(Function(E) E <> "RowChange 0"))
+        Finally
+            F.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EnterRaisesDoubleClickWhenEveryColumnIsReadOnly()
+        Dim F As Form = OpenGrid(Sub(G)
+                                     G.Grid.Column.Add("name", "名前", ColumnType.StringType, 100, 10, CellEdit.ReadOnlyMode)
+                                     G.Grid.Column.Add("code", "コード", ColumnType.LongType, 100, 10, CellEdit.ReadOnlyMode)
+                                     G.Grid.ReadOnlyFocus = False
+                                     G.EnterKeyType = EnterKey.DoubleClickMode
+                                 End Sub)
+        Dim Clicks As New List(Of String)
+        AddHandler Grid(F).DoubleClick, Sub(C, G, R, L, Rb) Clicks.Add(C & " " & G)
+        Try
+            For Line = 0 To 1
+                Grid(F).Record.AddNew()
+                Grid(F).Record.AddUpdate(LineEditMode.NewLine)
+            Next
+            Assert.False(Grid(F).CellFocus() And Part(F, "_TextE").Visible)
+            MoveTo(F, "code", 1)
+            Keys(Enter)
+            Assert.Equal({"code 1"}, Clicks)
+        Finally
+            F.Close()
+        End Try
+    End Sub
+End Class
