@@ -2,19 +2,7 @@
 ''' The check-box cells of the sample's 選択 (sentaku) column.
 ''' </summary>
 Public Class CheckControlTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open()
-    Private ReadOnly Events As New List(Of String)
-
-    Public Sub New()
-        AddHandler Grid(F).CellValueChange, Sub(C, G, R) Events.Add("CellValueChange " & C & " " & G)
-        AddHandler Grid(F).CellEndEdit, Sub(C, G, R) Events.Add("CellEndEdit " & C & " " & G)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
+    Inherits SampleFormTest
 
     ''' <summary>
     ''' Presses the middle of 選択 on a line, entering the cell by the press.
@@ -32,7 +20,7 @@ Public Class CheckControlTests
         PressBox(0)
         Assert.True(CType(Part(F, "_CheckB"), CheckBox).Checked)
         Keys(Enter)
-        Assert.Equal({"CellValueChange sentaku 0", "CellEndEdit sentaku 0"}, Events)
+        Assert.Equal({"CellValueChange sentaku 0", "CellEndEdit sentaku 0"}, EventsOf("CellValueChange", "CellEndEdit"))
         Assert.Equal(1L, Grid(F).Record.Value("sentaku", 0))
         Assert.True(Grid(F).Status.Changed(0))
         Assert.Equal(Global.DbGridEx.LineEditMode.NewEdit, Grid(F).Record.Status(0))
@@ -50,6 +38,6 @@ Public Class CheckControlTests
         Assert.Equal(0L, Grid(F).Record.Value("sentaku", 0))
         Assert.False(CType(Part(F, "_CheckB"), CheckBox).Checked)
         Assert.False(Grid(F).Status.Changed(0))
-        Assert.Empty(Events.Where(Function(E) E.StartsWith("CellEndEdit")))
+        Assert.Empty(EventsOf("CellEndEdit"))
     End Sub
 End Class

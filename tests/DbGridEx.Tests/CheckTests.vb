@@ -4,19 +4,7 @@ Imports DbGridEx
 ''' Record's checks, each giving the first record that fails, with and without deleted records.
 ''' </summary>
 Public Class CheckTests
-    Implements IDisposable
-
-    Private ReadOnly F As Form = Open()
-
-    Private ReadOnly Property R As _Record
-        Get
-            Return Grid(F).Record
-        End Get
-    End Property
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
+    Inherits SampleFormTest
 
     <Fact>
     Public Sub NullBlankAndZeroChecksFindTheFirstRecordThatFails()

@@ -2,19 +2,7 @@
 ''' The drop-down cells of the sample's 教科 (kyouka) column, whose items are grouped by filter.
 ''' </summary>
 Public Class ComboControlTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open()
-    Private ReadOnly Events As New List(Of String)
-
-    Public Sub New()
-        AddHandler Grid(F).CellValueChange, Sub(C, G, R) Events.Add("CellValueChange " & C & " " & G)
-        AddHandler Grid(F).CellEndEdit, Sub(C, G, R) Events.Add("CellEndEdit " & C & " " & G)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
+    Inherits SampleFormTest
 
     Private ReadOnly Property List As DataGridView
         Get
@@ -56,7 +44,7 @@ Public Class ComboControlTests
         Assert.False(List.Visible)
         Assert.Equal("数学", Part(F, "_ComboT").Text)
         Keys(Enter)
-        Assert.Equal({"CellValueChange kyouka 0", "CellEndEdit kyouka 0"}, Events)
+        Assert.Equal({"CellValueChange kyouka 0", "CellEndEdit kyouka 0"}, EventsOf("CellValueChange", "CellEndEdit"))
         Assert.Equal(2L, Grid(F).Record.Value("kyouka", 0))
         Assert.Equal(Global.DbGridEx.LineEditMode.NewEdit, Grid(F).Record.Status(0))
         Assert.True(Grid(F).Status.Changed(0))

@@ -5,24 +5,13 @@ Imports DbGridEx
 ''' Sorted by gakunen and kyouka, display line n is record n until the order changes.
 ''' </summary>
 Public Class GridLineTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open()
-    Private ReadOnly Address As New List(Of String)
-
-    Public Sub New()
-        AddHandler Grid(F).AddressChange, Sub(C, G, R) Address.Add(C & " " & G & " " & R)
-    End Sub
+    Inherits SampleFormTest
 
     Private ReadOnly Property G As _Grid
         Get
             Return Grid(F).Grid
         End Get
     End Property
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
 
     <Fact>
     Public Sub SortAndFilterDecideTheDisplayLinesThatValueAndGetRecordNoUse()
@@ -51,7 +40,7 @@ Public Class GridLineTests
         Pump(250)
         Assert.True(G.MoveRecordNo(9, "kamoku"))
         Pump(250)
-        Assert.Equal({"kamoku 2 2", "tani 3 3", "kamoku 6 6", "kamoku 9 9"}, Address)
+        Assert.Equal({"AddressChange kamoku 2", "AddressChange tani 3", "AddressChange kamoku 6", "AddressChange kamoku 9"}, EventsOf("AddressChange"))
         Assert.Equal(9, Grid(F).CurrentGrid.RowIndex)
     End Sub
 

@@ -4,19 +4,7 @@ Imports DbGridEx
 ''' Loading records and reading them back through Record, on the sample's eleven records.
 ''' </summary>
 Public Class RecordTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open()
-
-    Private ReadOnly Property R As _Record
-        Get
-            Return Grid(F).Record
-        End Get
-    End Property
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
+    Inherits SampleFormTest
 
     <Fact>
     Public Sub AnAddedRecordIsStoredShownAndColoured()

@@ -2,9 +2,7 @@
 ''' The sample's own jobs: its start and its three buttons.
 ''' </summary>
 Public Class SampleTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open(Register:=False)
+    Inherits SampleFormTest
 
     ' 学年, 教科, 科目, 単位 and 選択 of the eleven rows データ登録 registers, in order.
     Private Shared ReadOnly Registered As Object()() = {
@@ -13,8 +11,8 @@ Public Class SampleTests
         New Object() {1, 7, "書道", 2, 1}, New Object() {1, 7, "音楽", 2, 1}, New Object() {1, 7, "美術", 2, 1},
         New Object() {1, 8, "基礎家庭科", 2, 0}, New Object() {1, 9, "基礎コンピューター", 3, 0}}
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
+    Public Sub New()
+        MyBase.New(Register:=False)
     End Sub
 
     <Fact>

@@ -5,19 +5,7 @@ Imports DbGridEx
 ''' The sample registers its eleven records as NewLine.
 ''' </summary>
 Public Class StatusTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open()
-
-    Private ReadOnly Property R As _Record
-        Get
-            Return Grid(F).Record
-        End Get
-    End Property
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
+    Inherits SampleFormTest
 
     ''' <summary>
     ''' The records the Move calls stop on under the filter set.

@@ -2,20 +2,7 @@
 ''' Text and number cells of the sample: 科目 (kamoku, text) and 単位 (tani, number).
 ''' </summary>
 Public Class TextBoxControlTests
-    Implements IDisposable
-
-    Private ReadOnly F As Global.Sample.Form1 = Open()
-    Private ReadOnly Events As New List(Of String)
-
-    Public Sub New()
-        AddHandler Grid(F).CellValueChange, Sub(C, G, R) Events.Add("CellValueChange " & C)
-        AddHandler Grid(F).CellEndEdit, Sub(C, G, R) Events.Add("CellEndEdit " & C & " " & G)
-        AddHandler Grid(F).AddressChange, Sub(C, G, R) Events.Add("AddressChange " & C & " " & G)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-    End Sub
+    Inherits SampleFormTest
 
     <Fact>
     Public Sub AnEditIsStoredAndMarksTheRow()
@@ -23,7 +10,7 @@ Public Class TextBoxControlTests
         Assert.Equal("現代文", Part(F, "_TextE").Text)
         Type("koten")
         Keys(Enter)
-        Assert.Equal({"CellValueChange kamoku", "CellEndEdit kamoku 0", "AddressChange tani 0"}, Events.Where(Function(E) Not E.StartsWith("AddressChange kamoku")).Distinct())
+        Assert.Equal({"CellValueChange kamoku 0", "CellEndEdit kamoku 0", "AddressChange tani 0"}, Events.Where(Function(E) Not E.StartsWith("AddressChange kamoku")).Distinct())
         Assert.Equal("koten", Grid(F).Record.Value("kamoku", 0))
         Assert.Equal(Global.DbGridEx.LineEditMode.NewEdit, Grid(F).Record.Status(0))
         Assert.True(Grid(F).Status.Changed(0))
@@ -41,7 +28,7 @@ Public Class TextBoxControlTests
         Keys(Enter)
         Assert.Equal({"AddressChange kamoku 0", "CellEndEdit kamoku 0", "AddressChange tani 0", "AddressChange tani 1",
                       "AddressChange tani 0", "AddressChange kamoku 0", "AddressChange tani 0"},
-                     Events.Where(Function(E) Not E.StartsWith("CellValueChange")))
+                     EventsOf("AddressChange", "CellEndEdit"))
         Assert.Equal("x", Grid(F).Record.Value("kamoku", 0))
         Assert.Equal(5L, Grid(F).Record.Value("tani", 0))
     End Sub
