@@ -181,7 +181,7 @@ Public Class ComboControl
         insPub.fncAriaMake(insPub.Jobs.ComboDispX, insPub.Jobs.ComboDispY, False)
         RowHeight = insPub.Jobs.Y2 - insPub.Jobs.Y1
         ListHeight = insPub.Systems.ComboLine * RowHeight + 2
-        insPub.Controls.COMG.DefaultCellStyle.Font = New Font(insPub.Fonts.FontName, insPub.Fonts.FontSize)
+        insPub.Controls.COMG.Font = New Font(insPub.Fonts.FontName, insPub.Fonts.FontSize)
         insPub.Controls.COMG.RowTemplate.Height = RowHeight
         insPub.Controls.COMG.SetBounds(insPub.Jobs.X1, insPub.Jobs.Y2 + 1, insPub.Jobs.X2 - insPub.Jobs.X1, ListHeight)
         If insPub.Controls.MeForm.Height < insPub.Controls.COMG.Bottom Then
