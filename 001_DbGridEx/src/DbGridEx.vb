@@ -1114,10 +1114,11 @@ Public Class DbGridEx
             RaiseEvent LostFocus(sender, e)
         End If
         ' CellEndEdit is raised once per check edit, because EdittingCheck is cleared right after.
+        ' It names the cell the check box was opened on.
         If insPub.Jobs.EdittingCheck = True Then
-            dspy = insPub.Cursors.FocusedY
-            colnam = insPub.Columns(insPub.Cursors.FocusedX).Name
-            If insPub.Columns(insPub.Cursors.FocusedX).EventLock = False Then
+            dspy = insPub.Jobs.CheckDispY
+            colnam = insPub.Columns(insPub.Jobs.CheckDispX).Name
+            If insPub.Columns(insPub.Jobs.CheckDispX).EventLock = False Then
                 If insPub.Jobs.EdittingCheck = True Then
                     RaiseEvent CellEndEdit(colnam, dspy, insPub.Cursors.FocusRecordNo)
                 End If
@@ -1271,15 +1272,12 @@ Public Class DbGridEx
             RaiseEvent LostFocus(sender, e)
         End If
 
+        ' CellEndEdit names the cell the check box was opened on.
         If insPub.Jobs.EdittingCheck = True Then
-            dspy = insPub.Cursors.FocusedY
-            ' A FocusedX below 0 falls back to FocusX so a column name can still be read.
-            If insPub.Cursors.FocusedX < 0 Then
-                insPub.Cursors.FocusedX = insPub.Cursors.FocusX
-            End If
-            colnam = insPub.Columns(insPub.Cursors.FocusedX).Name
+            dspy = insPub.Jobs.CheckDispY
+            colnam = insPub.Columns(insPub.Jobs.CheckDispX).Name
 
-            If insPub.Columns(insPub.Cursors.FocusedX).EventLock = False Then
+            If insPub.Columns(insPub.Jobs.CheckDispX).EventLock = False Then
                 If insPub.Jobs.EdittingCheck = True Then
                     RaiseEvent CellEndEdit(colnam, dspy, insPub.Cursors.FocusRecordNo)
                 End If
@@ -1417,7 +1415,7 @@ Public Class DbGridEx
         End If
         ' ComboClick is raised before the list is opened through Evt_ButtonClick.
         colnam = insPub.Columns(insPub.Jobs.ComboDispX).Name
-        RaiseEvent ComboClick(colnam, insPub.Jobs.ComboDispX, insPub.Jobs.ComboDispY, insPub.Systems.MuseLButton, insPub.Systems.MuseRButton)
+        RaiseEvent ComboClick(colnam, insPub.Jobs.ComboDispY, insPub.fncGridLineToRecordLine(insPub.Jobs.ComboDispY), insPub.Systems.MuseLButton, insPub.Systems.MuseRButton)
         Call fncMouseClick(X, Y)
         Call insCombo.Evt_ButtonClick()
         insPub.Controls.TIMER_COMBOFCL.Interval = 50
@@ -2348,19 +2346,12 @@ ErrorProc:
             RaiseEvent LostFocus(sender, e)
         End If
 
-        ' When FocusedX or FocusedY is below 0, FocusX or FocusY is used instead, so CellEndEdit
-        ' names the cell that was being edited.
+        ' CellEndEdit names the cell that was being edited, the one the editor was opened on.
         If insPub.Jobs.EdittingText = True Then
-            If insPub.Cursors.FocusedX < 0 Then
-                insPub.Cursors.FocusedX = insPub.Cursors.FocusX
-            End If
-            If insPub.Cursors.FocusedY < 0 Then
-                insPub.Cursors.FocusedY = insPub.Cursors.FocusY
-            End If
-            dspy = insPub.Cursors.FocusedY
-            colnam = insPub.Columns(insPub.Cursors.FocusedX).Name
+            dspy = insPub.Jobs.TextDispY
+            colnam = insPub.Columns(insPub.Jobs.TextDispX).Name
 
-            If insPub.Columns(insPub.Cursors.FocusedX).EventLock = False Then
+            If insPub.Columns(insPub.Jobs.TextDispX).EventLock = False Then
                 If insPub.Jobs.EdittingText = True Then
                     RaiseEvent CellEndEdit(colnam, dspy, insPub.Cursors.FocusRecordNo)
                 End If
@@ -2629,11 +2620,12 @@ Loops:
             RaiseEvent LostFocus(prvSender, prvE)
         End If
 
-        If insPub.Cursors.FocusedX >= 0 And insPub.Cursors.FocusedY >= 0 Then
+        ' CellEndEdit names the cell the combo was opened on.
+        If insPub.Jobs.ComboDispX >= 0 And insPub.Jobs.ComboDispY >= 0 Then
             If insPub.Jobs.EdittingCombo = True Then
-                dspy = insPub.Cursors.FocusedY
-                colnam = insPub.Columns(insPub.Cursors.FocusedX).Name
-                If insPub.Columns(insPub.Cursors.FocusedX).EventLock = False Then
+                dspy = insPub.Jobs.ComboDispY
+                colnam = insPub.Columns(insPub.Jobs.ComboDispX).Name
+                If insPub.Columns(insPub.Jobs.ComboDispX).EventLock = False Then
                     If insPub.Jobs.EdittingCombo = True Then
                         ' Combo_EndEditEvent_IsEnd is shared with fncCellNextCheck. Whichever path
                         ' runs first raises CellEndEdit for the combo edit and sets the flag, and
@@ -3215,6 +3207,7 @@ Loops:
             End If
             If insPub.Jobs.EdittingText = True Then
                 insPub.Jobs.EdittingText = False
+                insPub.TextBoxCommonEdit.TextEdited = False
                 bitData = True
             End If
             If bitData = True Then

@@ -31,6 +31,17 @@ Public Class CheckControlTests
     End Sub
 
     <Fact>
+    Public Sub LeavingTheGridEndsTheEditOfThePressedCell()
+        ' Sorted so, display line 1 holds record 4.
+        Grid(F).Grid.Sort = "tani DESC, kyouka DESC"
+        Dim Ends As New List(Of String)
+        AddHandler Grid(F).CellEndEdit, Sub(C, G, Rc) Ends.Add(C & " " & G & " " & Rc)
+        PressBox(1)
+        ClickOutside()
+        Assert.Equal({"sentaku 1 4"}, Ends)
+    End Sub
+
+    <Fact>
     Public Sub ALockedRowIsNotToggled()
         Grid(F).Record.Lock(0, True)
         PressBox(0)

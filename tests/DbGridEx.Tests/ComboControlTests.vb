@@ -52,6 +52,23 @@ Public Class ComboControlTests
     End Sub
 
     <Fact>
+    Public Sub TheButtonAndLeavingTheGridAfterAPickNameTheLineAndRecordOfTheCell()
+        ' Sorted so, display line 1 holds record 4.
+        Grid(F).Grid.Sort = "tani DESC, kyouka DESC"
+        Dim Seen As New List(Of String)
+        AddHandler Grid(F).ComboClick, Sub(C, G, Rc, L, Rb) Seen.Add("ComboClick " & C & " " & G & " " & Rc)
+        AddHandler Grid(F).CellEndEdit, Sub(C, G, Rc) Seen.Add("CellEndEdit " & C & " " & G & " " & Rc)
+        MoveTo(F, "kamoku", 0)
+        MoveTo(F, "kyouka", 1)
+        Dim Button As Rectangle = Part(F, "_ComboB").Bounds
+        Click(Grid(F), Button.X + Button.Width \ 2, Button.Y + Button.Height \ 2)
+        Dim Item As Rectangle = List.GetCellDisplayRectangle(0, 1, False)
+        Click(List, Item.X + 5, Item.Y + Item.Height \ 2)
+        ClickOutside()
+        Assert.Equal({"ComboClick kyouka 1 4", "CellEndEdit kyouka 1 4"}, Seen)
+    End Sub
+
+    <Fact>
     Public Sub AWordSearchListsOnlyMatchingItemsUpToComboSearchItems()
         With Grid(F).Grid.Column.Combo
             .ItemClear("kyouka")

@@ -28,6 +28,15 @@ Public MustInherit Class SampleFormTest
         Return Events.Where(Function(E) Kinds.Contains(E.Split(" "c)(0))).ToArray()
     End Function
 
+    ''' <summary>
+    ''' Clicks a text box of the test's own beside the grid, so the focus leaves the grid.
+    ''' </summary>
+    Protected Sub ClickOutside()
+        Dim Box As New TextBox With {.Location = New Point(480, 220)}
+        F.Controls.Add(Box)
+        Click(Box, 5, 5)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         F.Close()
     End Sub

@@ -10,7 +10,8 @@ Public Class TextBoxControlTests
         Assert.Equal("現代文", Part(F, "_TextE").Text)
         Type("koten")
         Keys(Enter)
-        Assert.Equal({"CellValueChange kamoku 0", "CellEndEdit kamoku 0", "AddressChange tani 0"}, Events.Where(Function(E) Not E.StartsWith("AddressChange kamoku")).Distinct())
+        Assert.Equal({"AddressChange kamoku 0", "CellEndEdit kamoku 0", "AddressChange tani 0"}, EventsOf("AddressChange", "CellEndEdit"))
+        Assert.Equal({"CellValueChange kamoku 0"}, EventsOf("CellValueChange").Distinct())
         Assert.Equal("koten", Grid(F).Record.Value("kamoku", 0))
         Assert.Equal(Global.DbGridEx.LineEditMode.NewEdit, Grid(F).Record.Status(0))
         Assert.True(Grid(F).Status.Changed(0))
@@ -31,6 +32,20 @@ Public Class TextBoxControlTests
                      EventsOf("AddressChange", "CellEndEdit"))
         Assert.Equal("x", Grid(F).Record.Value("kamoku", 0))
         Assert.Equal(5L, Grid(F).Record.Value("tani", 0))
+    End Sub
+
+    <Fact>
+    Public Sub LeavingTheGridEndsTheEditOfTheEditedCell()
+        ' Sorted so, display line 1 holds record 4.
+        Grid(F).Grid.Sort = "tani DESC, kyouka DESC"
+        Dim Ends As New List(Of String)
+        AddHandler Grid(F).CellEndEdit, Sub(C, G, Rc) Ends.Add(C & " " & G & " " & Rc)
+        MoveTo(F, "kamoku", 0)
+        MoveTo(F, "tani", 1)
+        Type("7")
+        ClickOutside()
+        Assert.Equal({"tani 1 4"}, Ends)
+        Assert.Equal(7L, Grid(F).Record.Value("tani", 4))
     End Sub
 
     <Fact>
