@@ -461,7 +461,8 @@ Public Class DbGridEx
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Main_NotInit, "CreateGrid", "", 0)
             Exit Function
         End If
-        If insPub.Systems.ColumnCount <= 0 Then
+        ' Init has already registered the five system columns, so five means no column of the user.
+        If insPub.Systems.ColumnCount <= 5 Then
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Main_NoColumn, "CreateGrid", "", 0)
             Exit Function
         End If

@@ -5,7 +5,7 @@ Public Class logWrite
 
         ' Init must run before LogOut, which reuses this path. The path is fixed from the working
         ' folder when Init runs.
-        LogFilePath = Environment.CurrentDirectory & "\" & FileName
+        LogFilePath = Environment.CurrentDirectory & IO.Path.DirectorySeparatorChar & FileName
         ' False overwrites any existing file, so each Init starts a new log.
         Dim sw As New System.IO.StreamWriter(LogFilePath, False, System.Text.Encoding.GetEncoding("shift_jis"))
         Dim StringData As String = Now.ToString("HH:mm:ss.fff")

@@ -139,7 +139,6 @@ Public Class GridDefineTests
             Click(List, Item.X + 5, Item.Y + Item.Height \ 2)
             Assert.Equal(1L, Grid(F).Record.Value("a", 0))
             Assert.Equal(5, Grid(F).Record.ComboOption("a", 0))
-            MoveTo(F, "a", 0)
             Keys(Down)
             Item = List.GetCellDisplayRectangle(0, 0, False)
             Click(List, Item.X + 5, Item.Y + Item.Height \ 2)
@@ -164,6 +163,7 @@ Public Class GridDefineTests
 
     <Theory>
     <InlineData(Message.ErrorCodes.Main_NotInit, "CreateGrid")>
+    <InlineData(Message.ErrorCodes.Main_NoColumn, "CreateGrid")>
     <InlineData(Message.ErrorCodes.Main_NotInit, "Add")>
     <InlineData(Message.ErrorCodes.Column_NameDuplicat, "Add")>
     <InlineData(Message.ErrorCodes.Column_NameError, "EditMode")>
@@ -178,7 +178,7 @@ Public Class GridDefineTests
         Try
             If Expected <> Message.ErrorCodes.Main_NotInit Then
                 G.Init(Host)
-                G.Grid.Column.Add("name", "名前", ColumnType.StringType, 100, 10)
+                If Expected <> Message.ErrorCodes.Main_NoColumn Then G.Grid.Column.Add("name", "名前", ColumnType.StringType, 100, 10)
                 If Expected = Message.ErrorCodes.Combo_NotDropDown Then G.CreateGrid()
             End If
             Dim Boxes = MessageBoxes(Sub()

@@ -1,7 +1,7 @@
 Imports DbGridEx
 
 ''' <summary>
-''' The log file: a Shift-JIS file named after the working folder and the given name.
+''' The log file: a Shift-JIS file of the given name in the working folder.
 ''' </summary>
 Public Class LogWriteTests
     <Fact>
@@ -10,7 +10,7 @@ Public Class LogWriteTests
         IO.Directory.CreateDirectory(Folder)
         Dim Before As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = Folder
-        Dim Path As String = Environment.CurrentDirectory & "\" & "grid.log"
+        Dim Path As String = IO.Path.Combine(Folder, "grid.log")
         Try
             Dim Log As New logWrite
             IO.File.WriteAllText(Path, "old" & vbCrLf)
