@@ -313,6 +313,11 @@ L0:
 
         '更新データを格納
         insPub.DataSets.GridTable.Rows.Add(insPub.DataSets.AddTable)
+        ' Mono's DataGridView makes no row current when rows arrive in its bound source, where .NET
+        ' makes the first one current. The first display line in DispField is made current here.
+        If insPub.Controls.DGV.CurrentCell Is Nothing And insPub.Controls.DGV.RowCount > 0 Then
+            insPub.Controls.DGV.CurrentCell = insPub.Controls.DGV.Item(insPub.Systems.DispField, 0)
+        End If
 
         '再描画
         insPub.Controls.DGV.RefreshEdit()

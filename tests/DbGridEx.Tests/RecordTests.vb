@@ -34,6 +34,35 @@ Public Class RecordTests
     End Sub
 
     <Fact>
+    Public Sub RecordsLoadedBeforeTheGridHasFocusMakeLineZeroCurrent()
+        Dim Own As New Form
+        Dim G As New Global.DbGridEx.DbGridEx With {.Size = New Size(400, 300)}
+        Own.Controls.Add(G)
+        Dim Lines As New List(Of Integer)
+        Dim Current As Integer = -1
+        AddHandler G.RowChange, Sub(L) Lines.Add(L)
+        AddHandler Own.Load, Sub()
+                                 G.Init(Own)
+                                 G.Grid.Column.Add("name", "名前", ColumnType.StringType, 100, 10)
+                                 G.CreateGrid()
+                                 For Each Name As String In {"a", "b", "c"}
+                                     G.Record.AddNew()
+                                     G.Record.AddData("name", Name)
+                                     G.Record.AddUpdate(LineEditMode.NewLine)
+                                 Next
+                                 Current = G.CurrentGrid.RecordNo()
+                             End Sub
+        Try
+            Own.Show()
+            Pump(300)
+            Assert.Equal(0, Current)
+            Assert.Equal({0}, Lines.Distinct())
+        Finally
+            Own.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ClearEmptiesTheRecordsAndTheGrid()
         R.StatusFilter(LineStatus.AllLine)
         Assert.True(R.Clear())
