@@ -179,14 +179,15 @@ Public Class TextBoxControl
         If prvReadOnly Or insPub.Systems.EditLock Then Return False
 
         Value = insPub.TextBoxCommonEdit.ValueGet(insPub.Controls.TEXTE)
-        If Trim(insPub.Controls.TEXTE.Text) = "" OrElse (TypeOf Value Is Date AndAlso CDate(Value) = Date.MinValue) Then
-            Value = DBNull.Value
-        ElseIf insPub.TextBoxCommonEdit.FormatType = TextBoxCommon.FormatMode.NumMode Then
-            ' A number outside the column's range is not stored; TextBoxCommonEdit reports it when
-            ' TEXTE loses focus. As there, two limits of 0 mean no range.
+        If insPub.TextBoxCommonEdit.FormatType = TextBoxCommon.FormatMode.NumMode Then
+            ' A number, empty text read as 0, outside the column's range is not stored;
+            ' TextBoxCommonEdit reports it when TEXTE loses focus. As there, two limits of 0 mean no range.
             With insPub.TextBoxCommonEdit
                 If (.MaxValue <> 0 Or .MinValue <> 0) And (CDbl(Value) < .MinValue Or .MaxValue < CDbl(Value)) Then Return False
             End With
+        ElseIf Trim(insPub.Controls.TEXTE.Text) = "" OrElse (TypeOf Value Is Date AndAlso CDate(Value) = Date.MinValue) Then
+            ' Empty text in the other modes, and an empty date, are stored as null.
+            Value = DBNull.Value
         End If
         Return insPub.fncCellValueSet(insPub.Jobs.TextDispX, prvRecordLine, insPub.Jobs.TextDispY, Value)
     End Function

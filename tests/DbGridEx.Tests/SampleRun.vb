@@ -8,6 +8,7 @@ Imports System.Runtime.InteropServices
 Public Module SampleRun
     Public Const Enter As Integer = &HFF0D
     Public Const Tab As Integer = &HFF09
+    Public Const BackSpace As Integer = &HFF08
     Public Const Left As Integer = &HFF51
     Public Const Up As Integer = &HFF52
     Public Const Right As Integer = &HFF53

@@ -46,6 +46,16 @@ Public Class SampleTests
     End Sub
 
     <Fact>
+    Public Sub ReadPrintsAnEmptiedNumberAsZero()
+        Press(F, "Button1")
+        MoveTo(F, "tani", 2)
+        Keys(BackSpace, Enter)
+        Dim Lines = DebugLines(Sub() Press(F, "Button2"))
+        Assert.Equal(1 + 11 * 5, Lines.Length)
+        Assert.Equal("単位 = 0", Lines(1 + 2 * 5 + 3))
+    End Sub
+
+    <Fact>
     Public Sub ChangeCheckPrintsChangedOnlyForTheChangedRow()
         Press(F, "Button1")
         Assert.Equal(Enumerable.Repeat("No Chang", 11), DebugLines(Sub() Press(F, "Button3")))

@@ -75,5 +75,11 @@ Public Class TextBoxControlTests
         Dim Boxes = MessageBoxes(Sub() Keys(Enter))
         Assert.NotEmpty(Boxes)
         Assert.Equal(4L, Grid(F).Record.Value("tani", 1))
+        ' Emptied, a number reads as 0, under ValueMin.
+        Grid(F).Grid.Column.ValueMin("tani", 1)
+        MoveTo(F, "tani", 2)
+        Keys(BackSpace)
+        Assert.NotEmpty(MessageBoxes(Sub() Keys(Enter)))
+        Assert.Equal(3L, Grid(F).Record.Value("tani", 2))
     End Sub
 End Class
