@@ -2325,8 +2325,10 @@ ErrorProc:
     End Sub
 
     ''' <summary>
-    ''' The order is the common text handling, closing the editor, the group LostFocus and then
-    ''' CellEndEdit. FocusX and FocusY are reset only when focus has left every child.
+    ''' The order is closing the editor, the common text handling, the group LostFocus and then
+    ''' CellEndEdit. The editor is closed first, so the focus that a range message asks back
+    ''' cannot land in a hidden box. FocusX and FocusY are reset only when focus has left every
+    ''' child.
     ''' </summary>
     Private Sub _TextE_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles _TextE.LostFocus
         Dim bitEnd As Boolean
@@ -2339,9 +2341,9 @@ ErrorProc:
         If bitClose = True Then
             Exit Sub
         End If
+        Call insText.Evt_LostFocus()
         Call insPub.TextBoxCommonEdit.Event_LostFocus(sender, e, insPub.Controls.TEXTE)
 
-        Call insText.Evt_LostFocus()
         insPub.Events.GotFoucs = insPub.fncLostFocusCheck()
         If insPub.Events.GotFoucs = False Then
             RaiseEvent LostFocus(sender, e)
@@ -2704,6 +2706,13 @@ Loops:
             Exit Sub
         End If
         If insPub.Controls.DGV.RowCount = 0 Then
+            Exit Sub
+        End If
+        ' A modal box, such as the range message of the editor being left, disables the form and
+        ' ticks this timer in its own loop. The move waits until the box is closed and the focus
+        ' has settled, or the editor it opens would lose that focus again at once.
+        If insPub.Controls.DGV.CanFocus = False Then
+            insPub.Controls.TIMER_CURSOR.Start()
             Exit Sub
         End If
 
@@ -3132,6 +3141,11 @@ Loops:
             End If
             Call insButton.Evt_GotFocus(ColumnNo, DispLine)
         End If
+        ' The LostFocus of the editor left above runs inside DGV.Focus(). While a range message it
+        ' shows holds the focus, the LostFocus handlers find focus in no part of the grid and clear
+        ' FocusX and FocusY, so they are set again for the cell whose editor is now open.
+        insPub.Cursors.FocusX = ColumnNo
+        insPub.Cursors.FocusY = DispLine
 
         fncCellGotFocus = True
     End Function

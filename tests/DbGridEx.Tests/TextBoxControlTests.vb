@@ -72,14 +72,18 @@ Public Class TextBoxControlTests
         Grid(F).Grid.Column.ValueMax("tani", 10)
         MoveTo(F, "tani", 1)
         Type("99")
-        Dim Boxes = MessageBoxes(Sub() Keys(Enter))
-        Assert.NotEmpty(Boxes)
+        Assert.Single(MessageBoxes(Sub() Keys(Enter)))
         Assert.Equal(4L, Grid(F).Record.Value("tani", 1))
-        ' Emptied, a number reads as 0, under ValueMin.
+        ' The cursor stays on the cell the message left it on, and Enter moves on from there.
+        Keys(Enter)
+        Assert.Equal("AddressChange memo 1", EventsOf("AddressChange").Last())
+        ' Emptied, a number reads as 0, under ValueMin; left with Tab, which moves the focus too.
         Grid(F).Grid.Column.ValueMin("tani", 1)
         MoveTo(F, "tani", 2)
         Keys(BackSpace)
-        Assert.NotEmpty(MessageBoxes(Sub() Keys(Enter)))
+        Assert.Single(MessageBoxes(Sub() Keys(Tab)))
         Assert.Equal(3L, Grid(F).Record.Value("tani", 2))
+        Keys(Enter)
+        Assert.Equal("AddressChange memo 2", EventsOf("AddressChange").Last())
     End Sub
 End Class
