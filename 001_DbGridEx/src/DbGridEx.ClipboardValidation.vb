@@ -256,7 +256,7 @@ Public Class _Status
     ''' <summary>
     ''' Returns the lock state from before the call.
     ''' </summary>
-    Public Function Lock(RecordNo As Integer, Optional LockMode As Boolean = False) As Boolean
+    Public Function Lock(RecordNo As Integer, Optional LockMode As Boolean? = Nothing) As Boolean
         If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
             Return False
         End If
@@ -274,11 +274,10 @@ Public Class _Status
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_RangeOver, "Status.Lock", "", RecordNo)
             Return False
         End If
-        ' LockMode is a Boolean and is never Nothing, so the lock is always written. Lock(n)
-        ' without a second argument unlocks row n.
+        ' Lock(n) without a second argument only reads the lock of row n.
         If Not IsNothing(LockMode) Then
             ' Stored as 1 or 0, which matches the "= 1" test the other methods use.
-            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode, 1, 0)
+            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode.Value, 1, 0)
             Dim GridLineNo As Integer
             GridLineNo = insPub.fncRecordLineToGridLine(RecordNo)
             ' The table value is written either way. Grid cells are changed only for a
@@ -291,7 +290,7 @@ Public Class _Status
                     ' ReadOnly setting.
                     If insPub.Columns(i).EditType = CellEdit.EditMode Then
                         ColumnName = insPub.Columns(i).Name
-                        insPub.Controls.DGV.Item(ColumnName, GridLineNo).[ReadOnly] = LockMode
+                        insPub.Controls.DGV.Item(ColumnName, GridLineNo).[ReadOnly] = LockMode.Value
                     End If
                 Next i
             End If

@@ -34,6 +34,10 @@ Public Class DbGridEx
     Private prvJob_COM_Button As Boolean = False
     Private prvJob_COM_SubGridCrick As Boolean = False
     ''' <summary>
+    ''' The key of the last _ComboT PreviewKeyDown, for the KeyPress that follows it.
+    ''' </summary>
+    Private prvComboKeyCode As Keys
+    ''' <summary>
     ''' Marks what caused the next _TextE change. 0 means a key, 1 means a mouse press in _TextE,
     ''' and 2 means a cell move that loads a new value. Only 0 raises CellValueChange in
     ''' _TextE_TextChanged.
@@ -1640,88 +1644,89 @@ Public Class DbGridEx
             e.Handled = True
             Exit Sub
         End If
-        If e.KeyChar = Chr(40) Then
+        If prvComboKeyCode = Keys.Down Then
             If insPub.Controls.COMG.Visible = True Then
                 insPub.Controls.COMG.Focus()
             End If
             e.Handled = True
             Exit Sub
         End If
-        ' Each character checked from here on returns before CellValueChange is raised and before
-        ' the search timer starts.
-        If e.KeyChar = Chr(37) Then
+        ' Each key checked from here on returns before CellValueChange is raised and before the
+        ' search timer starts. KeyPress carries only the character, so the key is the one
+        ' PreviewKeyDown kept.
+        If prvComboKeyCode = Keys.Left Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(39) Then
+        If prvComboKeyCode = Keys.Right Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(38) Then
+        If prvComboKeyCode = Keys.Up Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(27) Then
+        If prvComboKeyCode = Keys.Escape Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(45) Then
+        If prvComboKeyCode = Keys.Insert Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(36) Then
+        If prvComboKeyCode = Keys.Home Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(35) Then
+        If prvComboKeyCode = Keys.End Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(34) Then
+        If prvComboKeyCode = Keys.PageDown Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(33) Then
+        If prvComboKeyCode = Keys.PageUp Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(44) Then
+        If prvComboKeyCode = Keys.PrintScreen Then
             Exit Sub
         End If
-        If e.KeyChar = ChrW(145) Then
+        If prvComboKeyCode = Keys.Scroll Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(19) Then
+        If prvComboKeyCode = Keys.Pause Then
             Exit Sub
         End If
-        If e.KeyChar = ChrW(144) Then
+        If prvComboKeyCode = Keys.NumLock Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(112) Then
+        If prvComboKeyCode = Keys.F1 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(113) Then
+        If prvComboKeyCode = Keys.F2 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(114) Then
+        If prvComboKeyCode = Keys.F3 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(115) Then
+        If prvComboKeyCode = Keys.F4 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(116) Then
+        If prvComboKeyCode = Keys.F5 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(117) Then
+        If prvComboKeyCode = Keys.F6 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(118) Then
+        If prvComboKeyCode = Keys.F7 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(119) Then
+        If prvComboKeyCode = Keys.F8 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(120) Then
+        If prvComboKeyCode = Keys.F9 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(121) Then
+        If prvComboKeyCode = Keys.F10 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(122) Then
+        If prvComboKeyCode = Keys.F11 Then
             Exit Sub
         End If
-        If e.KeyChar = Chr(123) Then
+        If prvComboKeyCode = Keys.F12 Then
             Exit Sub
         End If
 
@@ -1797,6 +1802,7 @@ Public Class DbGridEx
         If bitClose = True Then
             Exit Sub
         End If
+        prvComboKeyCode = e.KeyCode
         If e.KeyCode = Keys.Back Then
             Exit Sub
         ElseIf e.KeyCode = Keys.Return Or e.KeyCode = Keys.Tab Then
@@ -1974,13 +1980,17 @@ Public Class DbGridEx
 
         If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
             Font.Dispose()
+            StrFormat.Dispose()
             Exit Sub
         End If
         If insPub.Controls.DGV.ColumnHeadersVisible = False Then
             Font.Dispose()
+            StrFormat.Dispose()
             Exit Sub
         End If
 
+        ' The Graphics of the last paint is released before a new one takes its place.
+        insPub.Resources.dgvGraph.Dispose()
         insPub.Resources.dgvGraph = insPub.Controls.DGV.CreateGraphics
         insPub.Resources.dgvGraph.SetClip(insPub.fncClipAria())
 
@@ -2004,17 +2014,23 @@ Public Class DbGridEx
                 ' HeaderLine1, which gives a raised edge.
                 myPen = New Pen(insPub.Colors.HeaderLine2, 1)
                 insPub.Resources.dgvGraph.DrawLine(myPen, X1, Y1 + LOffset, X2 - 1, Y1 + LOffset)
+                myPen.Dispose()
                 myPen = New Pen(insPub.Colors.HeaderLine2, 1)
                 insPub.Resources.dgvGraph.DrawLine(myPen, X1, Y1 + LOffset, X1, Y2)
+                myPen.Dispose()
                 myPen = New Pen(insPub.Colors.HeaderLine1, 1)
                 insPub.Resources.dgvGraph.DrawLine(myPen, X2, Y1 + LOffset, X2, Y2)
+                myPen.Dispose()
                 myPen = New Pen(insPub.Colors.HeaderLine1, 1)
                 insPub.Resources.dgvGraph.DrawLine(myPen, X1, Y2, X2 + 1, Y2)
+                myPen.Dispose()
 
                 myPen = New Pen(insPub.Colors.HeaderLine2, 1)
                 insPub.Resources.dgvGraph.DrawLine(Pens.Black, insPub.Controls.DGV.Width - 1, 0, insPub.Controls.DGV.Width - 1, insPub.Controls.DGV.Height - 1)
+                myPen.Dispose()
                 myPen = New Pen(insPub.Colors.HeaderLine2, 1)
                 insPub.Resources.dgvGraph.DrawLine(Pens.Black, 0, 0, 0, insPub.Controls.DGV.Height - 1)
+                myPen.Dispose()
 
                 If insPub.Columns(x).HeaderVisible = True Then
                     ' The text is inset by MarginX and MarginY on every side and aligned by the
@@ -2025,6 +2041,7 @@ Public Class DbGridEx
         Next
 
         Font.Dispose()
+        StrFormat.Dispose()
     End Sub
 
     ''' <summary>
@@ -2057,11 +2074,14 @@ Public Class DbGridEx
         Dim Font As New Font(insPub.Fonts.FontName, insPub.Fonts.FontSize)
 
         If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
+            Font.Dispose()
             Exit Sub
         End If
 
         insPub.Systems.RowPostEvent = True
 
+        ' The Graphics of the last row is released before a new one takes its place.
+        insPub.Resources.dgvGraph.Dispose()
         insPub.Resources.dgvGraph = insPub.Controls.DGV.CreateGraphics
 
         On Error GoTo ErrorProc
@@ -2208,6 +2228,7 @@ Public Class DbGridEx
 ' Any failure while drawing shows the message and sets System_Error. From then on almost every
 ' method and handler here returns at once, and nothing in this class resets ErrorNo.
 ErrorProc:
+        Font.Dispose()
         insMsg.ErrMsgDisp(Err.Description, Err.Number, "DbGridEx.RowPostPaint")
         insPub.ErrorNo = Message.ErrorCodes.System_Error
         On Error GoTo 0

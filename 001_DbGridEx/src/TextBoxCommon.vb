@@ -1145,15 +1145,15 @@ Public Class TextBoxCommon
 
                                 Exit For
                             ElseIf (e.KeyCode.ToString = strText) Then
-                                ' An era name is two characters and fills two slots. At position 0
-                                ' they go into slots 0 and 1. The caret does not move after an era
-                                ' key.
+                                ' An era name is two characters and fills the two era slots: from
+                                ' the caret on the first slot, or from the slot before it on the
+                                ' second. The caret does not move after an era key.
                                 If (Struct_Text.SelectStart = 0) Then
                                     Me.strTextList(Struct_Text.SelectStart) = Microsoft.VisualBasic.Left(strNengo(intNengou), 1)
                                     Me.strTextList(Struct_Text.SelectStart + 1) = Microsoft.VisualBasic.Right(strNengo(intNengou), 1)
                                     Exit For
                                 Else
-                                    If (Me.Formats.strExList(Struct_Text.SelectStart - 1) <> "Fg") Then
+                                    If (Me.Formats.strExList(Struct_Text.SelectStart - 1) = "Fg") Then
                                         Me.strTextList(Struct_Text.SelectStart - 1) = Microsoft.VisualBasic.Left(strNengo(intNengou), 1)
                                         Me.strTextList(Struct_Text.SelectStart) = Microsoft.VisualBasic.Right(strNengo(intNengou), 1)
                                         Exit For
@@ -1222,9 +1222,14 @@ Public Class TextBoxCommon
                 Else
                     '       選択文字を消去
                     Struct_Text.Text = fncCenterCut(Struct_Text.Text, Struct_Text.SelectStart, Struct_Text.SelectLength)
-                    ' Any key not listed above, BS and Del among them, removes the selected text
-                    ' first. The key is then applied to the shortened text in Struct_Text.
+                    ' Any key not listed above removes the selected text first. BS and Del end
+                    ' there; another key is then applied to the shortened text in Struct_Text.
                     fncTextSet(TextB, Struct_Text.Text, Struct_Text.SelectStart, 0)
+                    If (KeyIn = KeyInCode.BS Or KeyIn = KeyInCode.Del) Then
+                        Me.StatusS.KeyCanDown = True
+                        Me.StatusS.KeyCanPress = True
+                        Return True
+                    End If
                 End If
             End If
 
@@ -2178,9 +2183,12 @@ Public Class TextBoxCommon
                 ' fncWarekiToSeireki then flags ErrDate.
                 strYoubi = Trim(Str(fncWarekiToSeireki(intNengouNo, CInt(Val(strText)))))
                 If TimeMode Then
-                    ' The assignment relies on implicit string-to-Date conversion, which parses
-                    ' with the current culture.
-                    dateReturnVal = strYoubi & "/" & strMonth & "/" & strDay & " " & strHour & ":" & strMinute & ":" & strSecond
+                    If IsDate(strYoubi & "/" & strMonth & "/" & strDay & " " & strHour & ":" & strMinute & ":" & strSecond) Then
+                        dateReturnVal = strYoubi & "/" & strMonth & "/" & strDay & " " & strHour & ":" & strMinute & ":" & strSecond
+                    Else
+                        Me.Errorst.ErrDate = True
+                        dateReturnVal = System.DateTime.MinValue
+                    End If
                 Else
                     If IsDate(strYoubi & "/" & strMonth & "/" & strDay) Then
                         dateReturnVal = strYoubi & "/" & strMonth & "/" & strDay
@@ -2195,6 +2203,7 @@ Public Class TextBoxCommon
                 If IsDate(strYoubi & "/" & strMonth & "/" & strDay & " " & strHour & ":" & strMinute & ":" & strSecond) Then
                     dateReturnVal = strYoubi & "/" & strMonth & "/" & strDay & " " & strHour & ":" & strMinute & ":" & strSecond
                 Else
+                    Me.Errorst.ErrDate = True
                     dateReturnVal = System.DateTime.MinValue
                 End If
             Else

@@ -185,6 +185,9 @@ Public Class TextBoxControl
             With insPub.TextBoxCommonEdit
                 If (.MaxValue <> 0 Or .MinValue <> 0) And (CDbl(Value) < .MinValue Or .MaxValue < CDbl(Value)) Then Return False
             End With
+        ElseIf TypeOf Value Is Date AndAlso insPub.TextBoxCommonEdit.Err_Date Then
+            ' Text that makes no date, such as month 13, is not stored; the cell keeps its value.
+            Return False
         ElseIf Trim(insPub.Controls.TEXTE.Text) = "" OrElse (TypeOf Value Is Date AndAlso CDate(Value) = Date.MinValue) Then
             ' Empty text in the other modes, and an empty date, are stored as null.
             Value = DBNull.Value

@@ -138,7 +138,7 @@ Public Class _CurrentGrid
 
     End Function
 
-    Public Function ComboFilter(ByVal ColumnName As String, Optional ByVal SetValue As Integer = 0) As Integer
+    Public Function ComboFilter(ByVal ColumnName As String, Optional ByVal SetValue As Integer? = Nothing) As Integer
 
         Dim ColumnIndex As Integer
         Dim RecordLine As Integer
@@ -172,8 +172,12 @@ Public Class _CurrentGrid
         ' The filter number is kept in its own table column named by the column definition.
         ColumnName0 = insPub.Columns(ColumnIndex).ComboFilterColumnName
 
-        ' The value returned is the one held before the write below.
-        RtnVal = CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName0))
+        ' The value returned is the one held before the write below. A DBNull filter reads as 0.
+        If IsDBNull(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName0)) Then
+            RtnVal = 0
+        Else
+            RtnVal = CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName0))
+        End If
         If IsNothing(SetValue) = False Then
             insPub.DataSets.GridTable.Rows(RecordLine).Item(ColumnName0) = SetValue
         End If
@@ -181,7 +185,7 @@ Public Class _CurrentGrid
         Return RtnVal
 
     End Function
-    Public Function ComboOption(ByVal ColumnName As String, Optional ByVal SetValue As Integer = 0) As Integer
+    Public Function ComboOption(ByVal ColumnName As String, Optional ByVal SetValue As Integer? = Nothing) As Integer
 
         Dim ColumnIndex As Integer
         Dim RecordLine As Integer
@@ -492,7 +496,7 @@ Public Class _CurrentGrid
         End If
         Return RtnVal
     End Function
-    Public Function ReadOnlyMode(ByVal ColumnName As String, Optional ByVal SetValue As Boolean = False) As Boolean
+    Public Function ReadOnlyMode(ByVal ColumnName As String, Optional ByVal SetValue As Boolean? = Nothing) As Boolean
 
         Dim RecordLine As Integer
         Dim GridLine As Integer

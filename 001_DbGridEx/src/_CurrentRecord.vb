@@ -249,7 +249,7 @@ Public Class _CurrentRecord
     '************************************************************************************
     ' モジュール関数 : コンボフィルター設定値の設定・取得
     ' 戻  り  値  : 設定前のフィルター値
-    Public Function ComboFilter(ByVal ColumnName As String, Optional ByVal ValueData As Integer = 0) As Integer
+    Public Function ComboFilter(ByVal ColumnName As String, Optional ByVal ValueData As Integer? = Nothing) As Integer
         ' Returns the filter value before the write. 0 is also the error return, so check ErrorNo.
         Dim intRecord As Integer
         Dim intColumn As Integer
@@ -296,9 +296,11 @@ Public Class _CurrentRecord
 
         strFilterColumn = insPub.Columns(intColumn).ComboFilterColumnName
         '----- フィルター設定値取得 -----
-        intCurValue = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(strFilterColumn))
-        ' ValueData is an Integer, so IsNothing is never true and the value is always written. A
-        ' call with only ColumnName therefore stores 0 and refreshes the cell display.
+        ' A DBNull filter, on a record added without AddFilter, reads as 0.
+        If Not IsDBNull(insPub.DataSets.GridTable.Rows(intRecord).Item(strFilterColumn)) Then
+            intCurValue = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(strFilterColumn))
+        End If
+        ' A call with only ColumnName reads; a given value is written and the cell redisplayed.
         If Not IsNothing(ValueData) Then
             insPub.DataSets.GridTable.Rows(intRecord).Item(strFilterColumn) = ValueData
             insPub.fncValueToControlDisp(intColumn, intRecord, "", ValueData)
@@ -310,7 +312,7 @@ Public Class _CurrentRecord
     '************************************************************************************
     ' モジュール関数 : オプション文字列設定値の設定・取得
     ' 戻  り  値  : 設定前のオプション値
-    Public Function ComboOption(ByVal ColumnName As String, Optional ByVal ValueData As Integer = 0) As Integer
+    Public Function ComboOption(ByVal ColumnName As String, Optional ByVal ValueData As Integer? = Nothing) As Integer
         Dim intRecord As Integer
         Dim intColumn As Integer
         Dim intCurValue As Integer
@@ -359,8 +361,8 @@ Public Class _CurrentRecord
         Else
             intCurValue = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(strColumnName))
         End If
-        ' As in ComboFilter, an Integer is never Nothing, so this always writes; a call with only
-        ' ColumnName stores 0. Unlike ComboFilter, the cell display is not refreshed here.
+        ' As in ComboFilter, a call with only ColumnName reads. Unlike ComboFilter, the cell
+        ' display is not refreshed after a write.
         If Not IsNothing(ValueData) Then
             insPub.DataSets.GridTable.Rows(intRecord).Item(strColumnName) = ValueData
         End If
@@ -704,7 +706,7 @@ Public Class _CurrentRecord
     ' 戻  り  値  : レコードの現在のロック状態
     '               True      ロック
     '               False     ロック無し
-    Public Function Lock(Optional ByVal LockMode As Boolean = False) As Boolean
+    Public Function Lock(Optional ByVal LockMode As Boolean? = Nothing) As Boolean
         Dim intRecord As Integer
         Dim intGridLine As Integer = 0
         Dim blnLock As Boolean
@@ -738,8 +740,8 @@ Public Class _CurrentRecord
             blnLock = True
         End If
 
-        ' LockMode is a Boolean, so this branch always runs. Lock() with no argument unlocks the
-        ' row, and the value returned is the lock state before this write.
+        ' Lock() with no argument only reads. The value returned is the lock state before any
+        ' write.
         If Not IsNothing(LockMode) Then
             ' Stored as 1 or 0. Delete, EditSet and Status treat exactly 1 as locked, while this
             ' method reads any nonzero value as locked. RecordNo() repeats the cursor checks and,

@@ -661,7 +661,7 @@ DuplicateEND:
     ''' Only for DropDown and DropDownList columns. Returns the filter value held before the write
     ''' below, and the write also redisplays the cell through fncValueToControlDisp.
     ''' </summary>
-    Public Function ComboFilter(ByVal ColumnName As String, ByVal GridLine As Integer, Optional ByVal SetValue As Integer = 0) As Integer
+    Public Function ComboFilter(ByVal ColumnName As String, ByVal GridLine As Integer, Optional ByVal SetValue As Integer? = Nothing) As Integer
 
         '--------------------------------------------------------------------------------------
         ' 機能      : ComboFilter
@@ -699,10 +699,15 @@ DuplicateEND:
         Record = insPub.fncGridLineToRecordLine(GridLine)
 
         FilterColumn = insPub.Columns(Column).ComboFilterColumnName
-        ' Read before the write, so the caller gets the previous value.
-        Rtn = insPub.DataSets.GridTable.Rows.Item(Record)(FilterColumn)
+        ' Read before the write, so the caller gets the previous value. A DBNull filter, on a record
+        ' added without AddFilter, reads as 0.
+        If IsDBNull(insPub.DataSets.GridTable.Rows.Item(Record)(FilterColumn)) Then
+            Rtn = 0
+        Else
+            Rtn = insPub.DataSets.GridTable.Rows.Item(Record)(FilterColumn)
+        End If
 
-        If Not IsDBNull(SetValue) Then
+        If Not IsNothing(SetValue) Then
             '値が設定されているか？
             insPub.DataSets.GridTable.Rows.Item(Record)(FilterColumn) = SetValue
             insPub.fncValueToControlDisp(Column, Record, "", SetValue)
@@ -714,7 +719,7 @@ DuplicateEND:
     ''' Works like ComboFilter but on the option column. A DBNull option reads as 0, and the cell
     ''' display is not refreshed after the write.
     ''' </summary>
-    Public Function ComboOption(ByVal ColumnName As String, ByVal GridLine As Integer, Optional ByVal SetValue As Integer = 0) As Integer
+    Public Function ComboOption(ByVal ColumnName As String, ByVal GridLine As Integer, Optional ByVal SetValue As Integer? = Nothing) As Integer
 
         '--------------------------------------------------------------------------------------
         ' 機能      : ComboOption
@@ -756,7 +761,7 @@ DuplicateEND:
         Else
             Rtn = insPub.DataSets.GridTable.Rows.Item(Record)(OptionColumn)
         End If
-        If Not IsDBNull(SetValue) Then
+        If Not IsNothing(SetValue) Then
             '値が設定されているか？
             insPub.DataSets.GridTable.Rows.Item(Record)(OptionColumn) = SetValue
         End If
@@ -1210,7 +1215,7 @@ FINDEND:
     ''' Returns the ReadOnly flag as it was before the write. It works on the DataGridView cell
     ''' itself, not on GridTable, and only after the column and line checks pass.
     ''' </summary>
-    Public Function ReadOnlyMode(ByVal ColumnName As String, ByVal GridLineNo As Integer, Optional ByVal SetValue As Boolean = False) As Boolean
+    Public Function ReadOnlyMode(ByVal ColumnName As String, ByVal GridLineNo As Integer, Optional ByVal SetValue As Boolean? = Nothing) As Boolean
 
         '--------------------------------------------------------------------------------------
         ' 機能      : ReadOnlyMode
@@ -1505,7 +1510,7 @@ FINDEND:
     ''' Same behaviour as ReadOnlyMode: the flag before the write is returned and the DataGridView
     ''' cell is changed.
     ''' </summary>
-    Public Function CellReadOnly(ByVal ColumnName As String, ByVal GridLineNo As Integer, Optional ByVal SetValue As Boolean = False) As Boolean
+    Public Function CellReadOnly(ByVal ColumnName As String, ByVal GridLineNo As Integer, Optional ByVal SetValue As Boolean? = Nothing) As Boolean
 
         '--------------------------------------------------------------------------------------
         ' 機能      : CellReadOnly
@@ -1603,7 +1608,7 @@ FINDEND:
     ''' Works like CellReadOnly on the row of the current cell, and updates Cursors.FocusY and
     ''' Cursors.FocusRecordNo. It needs a current cell.
     ''' </summary>
-    Public Function CurrentReadOnly(ByVal ColumnName As String, Optional ByVal SetValue As Boolean = False) As Boolean
+    Public Function CurrentReadOnly(ByVal ColumnName As String, Optional ByVal SetValue As Boolean? = Nothing) As Boolean
 
         '--------------------------------------------------------------------------------------
         ' 機能      : CurrentReadOnly

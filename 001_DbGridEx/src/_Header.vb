@@ -78,12 +78,12 @@ Public Class _Header
             Return insPub.Controls.DGV.RowHeadersWidth
         End Get
         Set(ByVal value As Integer)
-            insPub.Controls.DGV.RowHeadersWidth = value
-            ' A width below 5 hides the row headers and forces the width to 0. For example, 3
-            ' gives a hidden header with width 0.
+            ' A width below 5 hides the row headers, as CreateGrid does; the grid takes no row
+            ' header width below 4, so such a width is not set.
             If (value < 5) Then
                 insPub.Controls.DGV.RowHeadersVisible = False
-                insPub.Controls.DGV.RowHeadersWidth = 0
+            Else
+                insPub.Controls.DGV.RowHeadersWidth = value
             End If
         End Set
     End Property

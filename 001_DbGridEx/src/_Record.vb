@@ -834,8 +834,11 @@ L0:
             Return 0
         End If
 
-        ' The previous filter value is read and returned whether or not a new one is set.
-        RetData = CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(FilterColumnName))
+        ' The previous filter value is read and returned whether or not a new one is set. A null
+        ' filter, on a record added without AddFilter, reads as 0.
+        If IsDBNull(insPub.DataSets.GridTable.Rows(RecordLine).Item(FilterColumnName)) = False Then
+            RetData = CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(FilterColumnName))
+        End If
 
         ' ValueData defaults to Nothing, which for Integer is 0, so 0 means get only. A filter
         ' value of 0 cannot be written through this method.
@@ -927,13 +930,11 @@ L0:
             Return False
         End If
 
-        ' The lock is read before the range test below. RecordNo must therefore already be a valid
-        ' row index, or the row lookup throws.
-        If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
-            Return False
-        End If
-
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
+            ' A locked row is not deleted.
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+                Return False
+            End If
             ' Deleting only moves a row into a deleted state; the row stays in GridTable. NoEdit
             ' and Edited become Deleted, and NewLine and NewEdit become DeletedNewLine. A second
             ' delete leaves the state as it is.
@@ -980,17 +981,15 @@ L0:
             Return LineEditMode.Unknown
         End If
 
-        ' On a locked row this returns Unknown and leaves the state untouched. RecordNo must be in
-        ' range here too, since the lock is read before the range test.
-        If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
-            Return LineEditMode.Unknown
-        End If
-
         EditSet = LineEditMode.Unknown
 
         insPub.ErrorNo = Message.ErrorCodes.No_Error
 
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
+            ' On a locked row this returns Unknown and leaves the state untouched.
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+                Return LineEditMode.Unknown
+            End If
             ' Marks the row as edited and returns the resulting state. NewLine becomes NewEdit,
             ' and NoEdit or Unknown becomes Edited. Deleted and already-edited states stay as they
             ' are.
@@ -1228,7 +1227,7 @@ S110:
     ''' <param name="RecordNo">対象行No.</param>
     ''' <param name="LockMode">ロック状態</param>
     ''' <returns></returns>
-    Public Function [Lock](RecordNo As Integer, Optional LockMode As Boolean = False) As Boolean
+    Public Function [Lock](RecordNo As Integer, Optional LockMode As Boolean? = Nothing) As Boolean
         ' The return value is the lock state before this call: True means locked (1), False means
         ' unlocked.
         Dim RetData As Boolean
@@ -1247,15 +1246,14 @@ S110:
             End If
         Else
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_RangeOver, "Record.Lock", "", RecordNo)
-            RetData = False                                                            'Index範囲間外
+            Return False                                                               'Index範囲間外
         End If
 
 
         '処理を行う場合の設定
+        ' A call with only RecordNo reads the lock and changes nothing.
         If IsNothing(LockMode) = False Then
 
-            ' LockMode defaults to False. A call with only RecordNo therefore clears the lock and
-            ' makes the row's edit cells writable again.
             insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode = True, 1, 0)
 
             Dim Nrow As Integer
@@ -1705,8 +1703,17 @@ S110:
             Return False
         End If
 
-        ' The row under the record pointer is read as it stands, without checking BOF or EOF.
-        ' Position the pointer with a Move method first.
+        ' The row under the record pointer is read. Position the pointer with a Move method first.
+        If insPub.Records.DataSetBOF = True Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_BOF, "Record.CurrentIsNull", "", 0)
+            Return False                                                                       'OK:失敗
+        End If
+
+        If insPub.Records.DataSetEOF = True Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_EOF, "Record.CurrentIsNull", "", 0)
+            Return False                                                                       'OK:失敗
+        End If
+
         If IsDBNull(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(ColumnName)) = True Then
             RetData = True
         Else

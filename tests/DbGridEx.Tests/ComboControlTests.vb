@@ -82,6 +82,11 @@ Public Class ComboControlTests
         Type("bla")
         Assert.Equal({"Black"}, ListItems())
         Assert.NotEqual(Color.Yellow, List.DefaultCellStyle.BackColor)
+        ' Letters from p on are typing too: each raises CellValueChange and narrows the list.
+        MoveTo(F, "kyouka", 5)
+        Type("cy")
+        Assert.Equal({"Cyan"}, ListItems())
+        Assert.Equal(2, EventsOf("CellValueChange").Count(Function(E) E = "CellValueChange kyouka 5"))
         Grid(F).ComboSearchItems = 1
         MoveTo(F, "kyouka", 4)
         Type("b")

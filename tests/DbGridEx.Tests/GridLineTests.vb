@@ -66,13 +66,18 @@ Public Class GridLineTests
         Assert.False(G.ReadOnlyMode("kamoku", 1, True))
         Assert.False(G.CellReadOnly("kamoku", 2, True))
         Assert.True(G.CellReadOnly("kamoku", 2, True))
+        ' Without a value, these only read the flag.
+        Assert.True(G.ReadOnlyMode("kamoku", 1))
+        Assert.True(G.CellReadOnly("kamoku", 2))
         For Line = 1 To 2
             MoveTo(F, "kamoku", Line)
+            Assert.True(G.CurrentReadOnly("kamoku"))
             Assert.True(CType(Part(F, "_TextE"), TextBox).ReadOnly)
             Type("zz")
             Keys(Enter)
         Next
         Assert.Equal({"数学Ⅰ", "化学"}, {G.Value("kamoku", 1), G.Value("kamoku", 2)})
+        Assert.True(G.CellReadOnly("kamoku", 1) And G.CellReadOnly("kamoku", 2))
     End Sub
 
     <Fact>
@@ -81,8 +86,10 @@ Public Class GridLineTests
         ' Display line 0 is now 基礎家庭科 (record 9) and line 10 現代文 (record 0).
         Assert.Equal(9, G.GetRecordNo(0))
         Assert.Equal(1, G.ComboFilter("kyouka", 0, 2))
+        Assert.Equal(2, G.ComboFilter("kyouka", 0))
         Assert.Equal(2, Grid(F).Record.ComboFilter("kyouka", 9))
         Assert.Equal(0, G.ComboOption("kyouka", 0, 4))
+        Assert.Equal(4, G.ComboOption("kyouka", 0))
         Assert.Equal(4, Grid(F).Record.ComboOption("kyouka", 9))
         G.CellBackColor("kamoku", 0, Color.Lime)
         Dim Area As Rectangle = CellArea(F, "kamoku", 0)
@@ -133,7 +140,13 @@ Public Class GridLineTests
         Assert.True(C.EditSet())
         Assert.Equal(LineEditMode.NewEdit, C.Status())
         Assert.False(C.ReadOnlyMode("kamoku", True))
+        Assert.True(C.ReadOnlyMode("kamoku"))
         Assert.True(Grid(F).Grid.CellReadOnly("kamoku", 2, True))
+        Assert.Equal(1, C.ComboFilter("kyouka", 3))
+        Assert.Equal(3, C.ComboFilter("kyouka"))
+        Assert.Equal(0, C.ComboOption("kyouka", 5))
+        Assert.Equal(5, C.ComboOption("kyouka"))
+        Assert.Equal({3, 5}, {Grid(F).Record.ComboFilter("kyouka", 2), Grid(F).Record.ComboOption("kyouka", 2)})
         Assert.False(C.Lock(True))
         Assert.False(C.Delete())
         Assert.True(C.Lock(False))

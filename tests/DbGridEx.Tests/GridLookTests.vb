@@ -89,6 +89,20 @@ Public Class GridLookTests
     End Sub
 
     <Fact>
+    Public Sub ARowHeaderWidthBelowFiveHidesTheRowHeaders()
+        Dim F As Form = OpenTwoColumns(Sub(G)
+                                       End Sub)
+        Try
+            Grid(F).Grid.Header.RowWidth = 30
+            Assert.Equal(30, Grid(F).Grid.Header.RowWidth)
+            Grid(F).Grid.Header.RowWidth = 3
+            Assert.False(Grid(F).Grid.Header.RowVisble)
+        Finally
+            F.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AfterCloseInitAndCreateGridBuildTheGridAgain()
         Dim F As Form = OpenTwoColumns(Sub(G)
                                        End Sub)

@@ -140,8 +140,30 @@ Public Class RecordTests
         Assert.Equal(2, R.ComboFilter("kyouka", 2))
     End Sub
 
+    <Fact>
+    Public Sub ARecordAddedWithoutAFilterReadsFilterZeroAndReadsLeaveTheCodes()
+        R.AddNew()
+        R.AddData("gakunen", 3)
+        R.AddData("kyouka", 1)
+        R.AddUpdate(LineEditMode.NewLine)
+        ' Sorted by gakunen and kyouka, the new record is the last line.
+        Assert.Equal(0, R.ComboFilter("kyouka", 11))
+        Assert.Equal(0, Grid(F).Grid.ComboFilter("kyouka", 11))
+        MoveTo(F, "kamoku", 11)
+        Assert.Equal(0, Grid(F).CurrentGrid.ComboFilter("kyouka"))
+        Dim C As _CurrentRecord = Grid(F).CurrentRecord
+        C.FilterNotDelete()
+        Assert.True(C.MoveRecord(11))
+        Assert.Equal(0, C.ComboFilter("kyouka", 2))
+        Assert.Equal(2, C.ComboFilter("kyouka"))
+        Assert.Equal(0, C.ComboOption("kyouka", 3))
+        Assert.Equal(3, C.ComboOption("kyouka"))
+        Assert.Equal({2, 3}, {R.ComboFilter("kyouka", 11), R.ComboOption("kyouka", 11)})
+    End Sub
+
     <Theory>
     <InlineData(Message.ErrorCodes.Record_RangeOver)>
+    <InlineData(Message.ErrorCodes.Record_EOF)>
     <InlineData(Message.ErrorCodes.Record_EofMove)>
     <InlineData(Message.ErrorCodes.Record_BofMove)>
     <InlineData(Message.ErrorCodes.Column_NameError)>
@@ -151,6 +173,10 @@ Public Class RecordTests
         Select Case Expected
             Case Message.ErrorCodes.Record_RangeOver
                 Action = Sub() R.Value("kamoku", 11)
+            Case Message.ErrorCodes.Record_EOF
+                R.MoveLast()
+                R.MoveNext()
+                Action = Sub() R.CurrentIsNull("kamoku")
             Case Message.ErrorCodes.Record_EofMove
                 R.MoveLast()
                 R.MoveNext()

@@ -9,6 +9,7 @@ Public Module SampleRun
     Public Const Enter As Integer = &HFF0D
     Public Const Tab As Integer = &HFF09
     Public Const BackSpace As Integer = &HFF08
+    Public Const Delete As Integer = &HFFFF
     Public Const Left As Integer = &HFF51
     Public Const Up As Integer = &HFF52
     Public Const Right As Integer = &HFF53

@@ -63,7 +63,10 @@ Public Class StatusTests
         Assert.Equal(LineEditMode.Unknown, R.Status(0, LineEditMode.NoEdit))
         Assert.Equal(LineEditMode.NewLine, R.Status(0))
         Assert.Equal(11, Grid(F).Grid.Count)
+        ' Without a mode, Lock only reads.
         Assert.True(R.Lock(0))
+        Assert.False(R.Delete(0))
+        Assert.True(R.Lock(0, False))
         Assert.True(R.Delete(0))
         ' A record added read-only starts locked.
         R.AddNew()
@@ -71,6 +74,30 @@ Public Class StatusTests
         R.AddUpdate(LineEditMode.NewLine, True)
         Assert.True(R.Lock(11, True))
         Assert.False(R.Delete(11))
+    End Sub
+
+    <Fact>
+    Public Sub LockWithoutAModeReadsOnStatusAndCurrentRecordToo()
+        Dim C As _CurrentRecord = Grid(F).CurrentRecord
+        Grid(F).Status.Lock(1, True)
+        C.FilterNotDelete()
+        C.MoveRecord(2)
+        C.Lock(True)
+        Assert.True(Grid(F).Status.Lock(1))
+        Assert.True(C.Lock())
+        Assert.False(R.Delete(1) Or R.Delete(2))
+    End Sub
+
+    <Theory>
+    <InlineData("Lock")>
+    <InlineData("EditSet")>
+    Public Sub ARecordOutsideTheTableIsReportedOrRefused(ByVal Method As String)
+        Assert.False(R.Delete(11))
+        Assert.False(R.Delete(-1))
+        Dim Action As Action = Sub() R.EditSet(11)
+        If Method = "Lock" Then Action = Sub() R.Lock(11, True)
+        Assert.Equal({"DbGridEx エラー"}, MessageBoxes(Action))
+        Assert.Equal(Message.ErrorCodes.Record_RangeOver, Grid(F).ErrorCode)
     End Sub
 
     <Fact>

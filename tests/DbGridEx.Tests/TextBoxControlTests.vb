@@ -64,6 +64,56 @@ Public Class TextBoxControlTests
     End Sub
 
     <Fact>
+    Public Sub BackSpaceAndDeleteTakeOnlyTheSelection()
+        MoveTo(F, "kamoku", 0)
+        Dim Box As TextBox = CType(Part(F, "_TextE"), TextBox)
+        Box.Select(1, 1)
+        Keys(BackSpace)
+        Assert.Equal("現文", Box.Text)
+        Box.Select(0, 1)
+        Keys(Delete)
+        Assert.Equal("文", Box.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AnEraKeyFillsBothEraSlotsAndABadDateIsNotStored()
+        Dim D As Form = OpenGrid(Sub(G)
+                                     G.Grid.Column.Add("hi", "日付", Global.DbGridEx.ColumnType.DateType, 120, 20)
+                                     G.Grid.Column.Add("ji", "日時", Global.DbGridEx.ColumnType.DateTimeType, 200, 20)
+                                     G.Grid.Column.Add("wa", "和暦", Global.DbGridEx.ColumnType.DateTimeType, 200, 20)
+                                     G.Grid.Column.Format("hi", "(g)e/m/d")
+                                     G.Grid.Column.Format("wa", "ge/m/d h:n:s")
+                                 End Sub)
+        Try
+            With Grid(D).Record
+                .AddNew()
+                .AddData("hi", "1990/01/05")
+                .AddData("ji", "2020/01/05 10:20:30")
+                .AddData("wa", "2020/01/05 10:20:30")
+                .AddUpdate(Global.DbGridEx.LineEditMode.NewLine)
+            End With
+            Dim Box As TextBox = CType(Part(D, "_TextE"), TextBox)
+            MoveTo(D, "hi", 0)
+            ' The caret on the first era slot, after the literal "(".
+            Box.Select(1, 0)
+            Keys(AscW("s"c))
+            Assert.Equal("(昭和)02/01/05", Box.Text)
+            Keys(Enter)
+            ' Month 13 makes no date, with or without an era; the cells keep their values.
+            For Each Name As String In {"ji", "wa"}
+                MoveTo(D, Name, 0)
+                Box.Select(Box.Text.IndexOf("/") + 1, 0)
+                Type("13")
+                Keys(Enter)
+            Next
+            Assert.Equal(Global.DbGridEx.Message.ErrorCodes.No_Error, Grid(D).ErrorCode)
+            Assert.Equal({"2020/01/05 10:20:30", "2020/01/05 10:20:30"}, {Grid(D).Record.Value("ji", 0), Grid(D).Record.Value("wa", 0)})
+        Finally
+            D.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ANumberTakesDigitsOnlyAndNothingOverValueMax()
         MoveTo(F, "tani", 0)
         Type("a1")
