@@ -42,13 +42,13 @@ Public Class ButtonControl
                                 ) As Boolean
         Dim myBrush As SolidBrush
         Dim myForeBrush As SolidBrush
-        Dim myPen As New Pen(insPub.Colors.Line, 1)
+        Dim myPen As Pen
         Dim p_x1, p_x2, p_y1, p_y2 As Integer
         Dim MyRect As Rectangle
         Dim MySRectF As RectangleF
-        Dim SF As New StringFormat
+        Dim SF As StringFormat
         Dim DispString As String
-        Dim dFont As New Font(insPub.Fonts.FontName, insPub.Fonts.FontSize)
+        Dim dFont As Font
 
         ' Returns False on a pending error. Exit Function also returns False for NoDispMode and
         ' SystemField columns, which are not drawn.
@@ -58,6 +58,10 @@ Public Class ButtonControl
            insPub.Columns(ColumnNo).EditType = CellEdit.SystemField Then
             Exit Function
         End If
+        ' The pen, format and font are made only for a cell that is drawn.
+        myPen = New Pen(insPub.Colors.Line, 1)
+        SF = New StringFormat
+        dFont = New Font(insPub.Fonts.FontName, insPub.Fonts.FontSize)
 
         ' A DBNull value is drawn as an empty caption.
         If IsDBNull(DispObj) Then DispObj = ""
@@ -79,6 +83,7 @@ Public Class ButtonControl
         ' BackColor fills the whole cell as the button face. The caption is drawn in
         ' insPub.Colors.Fore.
         insPub.Resources.dgvGraph.FillRectangle(myBrush, MyRect)
+        myBrush.Dispose()
 
         ' ボタン表面の描画
         p_x1 = p_x1
@@ -100,16 +105,19 @@ Public Class ButtonControl
         ' top and left and a shadow one pixel inside the bottom and right give the raised look.
         insPub.Resources.dgvGraph.DrawLine(myPen, p_x2, p_y1, p_x2, p_y2)
 
+        myPen.Dispose()
         myPen = New Pen(insPub.Colors.ButtonHightLight, 1)
         ' The highlight stops two pixels short and the shadow one short, so the shadow takes the
         ' corners. With X1 10 and X2 90, the top highlight runs from 11 to 88 and the right shadow
         ' sits at 89.
         insPub.Resources.dgvGraph.DrawLine(myPen, p_x1 + 1, p_y1 + 1, p_x2 - 2, p_y1 + 1)
         insPub.Resources.dgvGraph.DrawLine(myPen, p_x1 + 1, p_y1 + 1, p_x1 + 1, p_y2 - 2)
+        myPen.Dispose()
         myPen = New Pen(insPub.Colors.ButtonShadow, 1)
         insPub.Resources.dgvGraph.DrawLine(myPen, p_x1 + 1, p_y2 - 1, p_x2 - 1, p_y2 - 1)
         insPub.Resources.dgvGraph.DrawLine(myPen, p_x2 - 1, p_y1 + 1, p_x2 - 1, p_y2 - 1)
 
+        myPen.Dispose()
         SF.Dispose()
         dFont.Dispose()
         Return True

@@ -386,9 +386,9 @@ Public Class CodeFind
         End If
 
         ' Steps before searching, so the current record is never matched again. Stepping from the
-        ' last record gives intCount, EOF and False.
+        ' last record, or on from the end, gives EOF and False.
         intRecNo = intRecNo + 1
-        If intRecNo = intCount Then
+        If intRecNo >= intCount Then
             bitEOF = True
             bitBOF = False
             MoveNext = False

@@ -240,11 +240,11 @@ Public Class DbGridEx
             Return insPub.Sizes.Magnification
         End Get
         Set(ByVal value As Single)
-            ' Each set multiplies the current FontSize again. For example, 9 set to 1.5 twice
-            ' gives 13.5 and then 20.25. Cell areas are rescaled only by the next CreateGrid.
+            ' FontSize is taken back from the former magnification to the new one, so 9 set to 1.5
+            ' twice stays 13.5. Cell areas are rescaled only by the next CreateGrid.
+            insPub.Fonts.FontSize = insPub.Fonts.FontSize / insPub.Sizes.Magnification * value
             insPub.Sizes.Magnification = value
             insPub.Sizes.ComboBWidth_R = fncMagnification(insPub.Sizes.ComboBWidth)
-            insPub.Fonts.FontSize = insPub.Fonts.FontSize * value
         End Set
     End Property
 
@@ -319,9 +319,9 @@ Public Class DbGridEx
                     str2 = Trim(str2)
                     ' Val gives 0 for text that is not a number. That makes every fncMagnification
                     ' result 0 and shrinks the layout to nothing.
+                    insPub.Fonts.FontSize = insPub.Fonts.FontSize / insPub.Sizes.Magnification * Val(str2)
                     insPub.Sizes.Magnification = Val(str2)
                     insPub.Sizes.ComboBWidth_R = fncMagnification(insPub.Sizes.ComboBWidth)
-                    insPub.Fonts.FontSize = insPub.Fonts.FontSize * insPub.Sizes.Magnification
                 End If
             ElseIf InStr(str1, "READONLYBACKCOLOR") > 0 Then
                 intP = InStr(str1, "=")

@@ -32,7 +32,7 @@ Public Class Message
     ''' statement. No_Error shows no dialog.
     ''' </summary>
     Public Function MsgDisp(ByVal ErrorNo As ErrorCodes, ByVal FunctionName As String, _
-                            Optional ByVal ColumnName As String = "", Optional ByVal RecordNo As Integer = Nothing) As ErrorCodes
+                            Optional ByVal ColumnName As String = "", Optional ByVal RecordNo As Integer? = Nothing) As ErrorCodes
         Dim buf As String = ""
         Dim tmp As String
         ' Codes without a case here, such as System_Error, leave the description empty but still
@@ -81,7 +81,8 @@ Public Class Message
             If (ColumnName <> "") Then
                 tmp = tmp & "カラム名＝" & ColumnName & vbCrLf
             End If
-            If (IsDBNull(RecordNo) = False) Then
+            ' A call without RecordNo leaves out the row line.
+            If (IsNothing(RecordNo) = False) Then
                 ' Str puts a leading space before a non-negative number, so 12 becomes " 12".
                 tmp = tmp & "行番号＝" & Str(RecordNo) & vbCrLf
             End If

@@ -809,8 +809,9 @@ Public Class PubClass
         ' Child control 1 is taken as the vertical scroll bar and 0 as the horizontal one,
         ' matching fncAriaMake.
         If Controls.DGV.Controls.Item(1).Visible Then
-            X2 = X2 - Sizes.Scroll - 2
+            X2 = X2 - Sizes.Scroll
         End If
+        X2 = X2 - 2
         Y2 = Controls.DGV.Height
         If Controls.DGV.Controls.Item(0).Visible Then
             Y2 = Y2 - Sizes.Scroll

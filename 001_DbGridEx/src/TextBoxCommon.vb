@@ -2359,6 +2359,8 @@ Public Class TextBoxCommon
             Loop
 
             '   Right
+            ' The fallback starts again from StartPoint, as -1 would count as editable.
+            intLp = StartPoint
             Do While (intLp <= LengthMax)
                 If (fncExListCheck(intLp, False) = "") Then
                     Return intLp
@@ -2377,6 +2379,7 @@ Public Class TextBoxCommon
             Loop
 
             '   Left
+            intLp = StartPoint
             Do While (intLp >= 0)
                 If (fncExListCheck(intLp, False) = "") Then
                     Return intLp

@@ -247,10 +247,10 @@ ItemsADD_Err:
         End If
         Dim colpos As Integer
         ' Only DropDown and DropDownList columns take this setting; columns of other types return
-        ' False.
+        ' False with Combo_NotDropDown.
         colpos = insPub.fncColumnNameToNo(ColumnName, False)
         If colpos < 0 Then
-            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Grid_NotCreateGrid, "Grid.Column.Combo.NullLine", ColumnName, 0)
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, "Grid.Column.Combo.NullLine", ColumnName, 0)
             Return False
         End If
         If insPub.Columns(colpos).Type = ColumnType.DropDown Then
@@ -265,6 +265,7 @@ ItemsADD_Err:
             End If
             Return True
         End If
+        insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Combo_NotDropDown, "Grid.Column.Combo.NullLine", ColumnName, 0)
         Return False
     End Function
 
@@ -283,7 +284,7 @@ ItemsADD_Err:
         ' drop-down columns only.
         colpos = insPub.fncColumnNameToNo(ColumnName, False)
         If colpos < 0 Then
-            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Grid_NotCreateGrid, "Grid.Column.Combo.NullValue", ColumnName, 0)
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, "Grid.Column.Combo.NullValue", ColumnName, 0)
             Return False
         End If
         If insPub.Columns(colpos).Type = ColumnType.DropDown Then
@@ -298,6 +299,7 @@ ItemsADD_Err:
             End If
             Return True
         End If
+        insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Combo_NotDropDown, "Grid.Column.Combo.NullValue", ColumnName, 0)
         Return False
     End Function
 
@@ -331,6 +333,7 @@ ItemsADD_Err:
             End If
             Return True
         End If
+        insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Combo_NotDropDown, "Grid.Column.Combo.WordSearch", ColumnName, 0)
         Return False
     End Function
 

@@ -78,6 +78,11 @@ Public Class _CurrentRecord
         End If
 
         intColumn = insPub.fncColumnNameToNo(ColumnName, False)
+        If intColumn < 0 Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, _
+                                            "CurrentRecord.CellBackColor", ColumnName, 0)
+            Exit Function
+        End If
 
         strColorColumn = insPub.Columns(intColumn).ColorColumnNameBack
         ' Color is a structure, so an omitted ColorValue arrives as Color.Empty. ToHtml turns
@@ -132,6 +137,11 @@ Public Class _CurrentRecord
         End If
 
         intColumn = insPub.fncColumnNameToNo(ColumnName, False)
+        If intColumn < 0 Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Column_NameError, _
+                                            "CurrentRecord.CellFoerColor", ColumnName, 0)
+            Exit Function
+        End If
 
         strColorColumn = insPub.Columns(intColumn).ColorColumnNameFore
         If IsDBNull(ColorValue) Then
@@ -583,10 +593,19 @@ Public Class _CurrentRecord
         Dim blnIsDay As Boolean
 
         ' Starts as True and is only ever cleared. DBNull, a column that is neither DateTimeType
-        ' nor DateType, or a date on the first day gives False.
+        ' nor DateType, text that is no date, or a date on the first day gives False.
         blnIsDay = True
         '----- エラーチェック -----
         If Not (insPub.ErrorNo = Message.ErrorCodes.No_Error) Then
+            Return False
+        End If
+
+        If insPub.Records.DataSetBOF Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_BOF, "CurrentRecord.IsDay", "", 0)
+            Return False
+        End If
+        If insPub.Records.DataSetEOF Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_EOF, "CurrentRecord.IsDay", "", 0)
             Return False
         End If
 
@@ -607,12 +626,16 @@ Public Class _CurrentRecord
                 If CDate(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(ColumnName)) < CDate("0001/1/2") Then
                     blnIsDay = False
                 End If
+            Else
+                blnIsDay = False
             End If
         ElseIf insPub.Columns(intColumn).Type = ColumnType.DateType Then
             If IsDate(CStr(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(ColumnName))) Then
                 If CDate(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(ColumnName)) < CDate("0001/1/2") Then
                     blnIsDay = False
                 End If
+            Else
+                blnIsDay = False
             End If
         Else
             blnIsDay = False
@@ -632,6 +655,15 @@ Public Class _CurrentRecord
         blnIsNULL = False
         '----- エラーチェック -----
         If Not (insPub.ErrorNo = Message.ErrorCodes.No_Error) Then
+            Return False
+        End If
+
+        If insPub.Records.DataSetBOF Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_BOF, "CurrentRecord.IsNull", "", 0)
+            Return False
+        End If
+        If insPub.Records.DataSetEOF Then
+            insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_EOF, "CurrentRecord.IsNull", "", 0)
             Return False
         End If
 

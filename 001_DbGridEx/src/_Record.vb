@@ -298,10 +298,10 @@ L0:
 
         On Error GoTo L0
 
-        ' The row is found again below by this key value. Whatever is written to KeyField must
-        ' equal KeyCDX, or the RecordNo column is never filled. KeyNo itself is not advanced in
-        ' this method.
-        KeyCDX = insPub.Systems.KeyNo + 1L
+        ' The row is found again below by the key AddNew gave it. Whatever is written to KeyField
+        ' must equal KeyCDX, or the RecordNo column is never filled. KeyNo itself is not advanced
+        ' in this method.
+        KeyCDX = CLng(insPub.DataSets.AddTable.Item(insPub.Systems.KeyField))
 
         'シーケンシャルNo.
         insPub.DataSets.AddTable.Item(insPub.Systems.KeyField) = KeyCDX
