@@ -390,8 +390,6 @@ Public Class DbGridEx
     ''' grid works.
     ''' </summary>
     Public Function Close() As Boolean
-        Dim i As Integer
-
         bitClose = True
         _Timer_Cursor.Stop()
         _Timer_Mouse.Stop()
@@ -439,14 +437,10 @@ Public Class DbGridEx
         Dim bitCheck As Boolean
         Dim i As Integer
         Dim W As Integer
-        Dim X1 As Integer
-        Dim X1R As Integer
         Dim LineNo As Integer
         Dim LineNo2 As Integer
         Dim CTX1 As Integer
         Dim CTX1R As Integer
-        Dim CTX2 As Integer
-        Dim CTX2R As Integer
         Dim CTY1 As Integer
         Dim CTY1R As Integer
         Dim CTY2 As Integer
@@ -2307,11 +2301,6 @@ ErrorProc:
     ''' so a later move or focus loss raises CellEndEdit.
     ''' </summary>
     Private Sub _TextE_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles _TextE.KeyDown
-        Dim dspy As Integer
-        Dim dspx As Integer
-        Dim rcdy As Integer
-        Dim colnam As String
-
         If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
             Exit Sub
         End If
@@ -2326,11 +2315,6 @@ ErrorProc:
     End Sub
 
     Private Sub _TextE_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles _TextE.KeyPress
-        Dim dspy As Integer
-        Dim dspx As Integer
-        Dim rcdy As Integer
-        Dim colnam As String
-
         If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
             Exit Sub
         End If
@@ -2352,7 +2336,6 @@ ErrorProc:
     ''' child.
     ''' </summary>
     Private Sub _TextE_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles _TextE.LostFocus
-        Dim bitEnd As Boolean
         Dim dspy As Integer
         Dim colnam As String
 
@@ -2827,32 +2810,15 @@ Loops:
         Dim intY1 As Integer
         Dim intX2 As Integer
         Dim intY2 As Integer
-        Dim intDGVX1 As Integer
-        Dim intDGVY1 As Integer
-        Dim intDGVX2 As Integer
-        Dim intDGVY2 As Integer
 
-        Dim strDB As String
-        Dim strBo As String
-        Dim strFo As String
-        Dim ptyBo As Color
-        Dim ptyFo As Color
-        Dim intData As Integer
-        Dim bolData As Boolean
-        Dim dspy As Integer
         Dim rcdy As Integer
         Dim chrData As String
 
-        Dim intFrom As Integer
-        Dim intLine As Integer
-        Dim intDspLine As Integer
         Dim rctX1 As Integer
         Dim rctX2 As Integer
 
-        Dim dspy2 As Integer
         Dim iLeft As Integer
         Dim iSlide As Integer
-        Dim iReMake As Integer
         Dim iValue As Integer
 
         fncCellGotFocus = False
@@ -3176,10 +3142,6 @@ Loops:
     ''' moves to the next cell.
     ''' </summary>
     Private Function fncCellNextCheck(Optional ByVal MoveMode As CellMoveMode = CellMoveMode.NextCell) As Boolean
-        Dim MF1x As Integer
-        Dim MF1y As Integer
-        Dim MF2x As Integer
-        Dim MF2y As Integer
         Dim dspy As Integer
         Dim colnam As String
         Dim bitData As Boolean
@@ -3322,9 +3284,6 @@ Loops:
         Dim Y As Integer
         Dim ColumnNo As Integer
         Dim DspLine As Integer
-        Dim CellNo As Integer
-        Dim CL As Integer
-        Dim CR As Integer
         Dim rctX1 As Integer
         Dim rctX2 As Integer
         Dim bitCheck As Boolean
@@ -3335,7 +3294,6 @@ Loops:
         Dim Y1 As Integer
         Dim X2 As Integer
         Dim Y2 As Integer
-        Dim DspX As Integer
         Dim DspY As Integer
         Dim RecordLine As Integer
         Dim colnam As String

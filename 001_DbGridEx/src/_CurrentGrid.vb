@@ -234,7 +234,6 @@ Public Class _CurrentGrid
     '   グリッドのデータを削除・未登録データの場合は消去状態にする
     Public Function Delete() As Boolean
         Dim RecordLine As Integer
-        Dim GridLine As Integer
         Dim RtnVal As Boolean = False
 
         '前処理チェック
@@ -284,7 +283,6 @@ Public Class _CurrentGrid
     End Function
     Public Function EditSet() As Boolean
         Dim RecordLine As Integer
-        Dim GridLine As Integer
         Dim RtnVal As Boolean = False
 
         If insPub.ErrorNo <> ErrorCodes.No_Error Then
@@ -499,7 +497,6 @@ Public Class _CurrentGrid
     Public Function ReadOnlyMode(ByVal ColumnName As String, Optional ByVal SetValue As Boolean? = Nothing) As Boolean
 
         Dim RecordLine As Integer
-        Dim GridLine As Integer
         Dim RtnVal As Boolean = False
         Dim ColumnIndex As Integer
 
@@ -685,14 +682,11 @@ Public Class _CurrentGrid
     ''' </summary>
     Public Function ValueChange(ByVal ChangeColumn As String, ByVal Distnation As LineChange, Optional ByVal MoveColumn As String = "") As Boolean
 
-        Dim fncReturn As Boolean
         Dim RtnValue As Object = Nothing
         Dim RecordLine As Integer
         Dim OtherRecordLine As Integer
         Dim GridLine As Integer
         Dim OtherGridLine As Integer
-        Dim ErrReturn As String
-        Dim EditMode As LineEditMode
         Dim ColumnIndex As Integer
 
 

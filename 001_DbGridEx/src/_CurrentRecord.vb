@@ -444,7 +444,6 @@ Public Class _CurrentRecord
     Public Function EditSet() As LineEditMode
         Dim enumEditMode As LineEditMode
         Dim intRecord As Integer
-        Dim intGridLine As Integer
 
         '----- エラーチェック -----
         If Not (insPub.ErrorNo = Message.ErrorCodes.No_Error) Then
