@@ -3270,7 +3270,7 @@ Loops:
 
         dspW = intX2 - intX1
         dspH = intY2 - intY1
-        myRectF = New RectangleF(CType(intX1, Single), CType(intY1, Single), CType(dspW, Single), CType(dspH, Single))
+        myRectF = New RectangleF(intX1, intY1, dspW, dspH)
         myBrush = New SolidBrush(insPub.Colors.HeaderFont)
         insPub.Resources.dgvGraph.DrawString(DispString, StringFont, myBrush, myRectF, StringFormats)
         myBrush.Dispose()

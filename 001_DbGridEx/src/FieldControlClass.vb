@@ -32,7 +32,7 @@ Public Class FieldControlClass
     Public Function FieldLoad(FieldName As String, IndexNo As Integer) As Boolean
 
         If FieldCount >= FieldDimMax Then
-            FieldDimMax = CInt(FieldDimMax * 2)
+            FieldDimMax = FieldDimMax * 2
             ReDim Preserve FieldList(FieldDimMax)
             ReDim Preserve IndexList(FieldDimMax)
         End If
@@ -63,7 +63,7 @@ Public Class FieldControlClass
             wk = "#'" & FieldList(i) & "'#"
             wkLen = Len(wk)
             If ScanDimMax <= ScanCount + wkLen Then
-                ScanDimMax = CInt(ScanDimMax * 2)
+                ScanDimMax = ScanDimMax * 2
                 ReDim Preserve ScanIndex(ScanDimMax)
             End If
             strFields = strFields & wk
@@ -72,7 +72,7 @@ Public Class FieldControlClass
                 ScanCount = ScanCount + 1
             Next
             If ScanDimMax <= ScanCount + 3 Then
-                ScanDimMax = CInt(ScanDimMax * 2)
+                ScanDimMax = ScanDimMax * 2
                 ReDim Preserve ScanIndex(ScanDimMax)
             End If
             strFields = strFields & " , "

@@ -1274,19 +1274,19 @@ Public Class PubClass
             Controls.BUTT.Text = Value
             Controls.BUTT.Refresh()
         ElseIf Columns(wColumnNo).Type = ColumnType.DateTimeType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.DateType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.DecimalType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.LongType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.StringType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.PostNoType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.TelNoType Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         ElseIf Columns(wColumnNo).Type = ColumnType.CheckBoxType Then
             If IsDBNull(Value) Then
                 Controls.CHKB.Checked = False
@@ -1304,7 +1304,7 @@ Public Class PubClass
             Filter = DataSets.GridTable.Rows(RecNo).Item(FilterField)
             Controls.COMT.Text = fncComboCodeToString(wColumnNo, Value, Filter)
         ElseIf Columns(wColumnNo).Type = ColumnType.DropDown Then
-            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, CObj(Value))
+            Controls.TEXTE.Text = fnc_Text_ConvString(wColumnNo, Value)
         End If
 
         Return True

@@ -126,7 +126,7 @@ Public Class _CurrentGrid
             Return False
         End If
 
-        RecordLine = insPub.fncGridLineToRecordLine(CInt(insPub.Controls.DGV.CurrentCell.RowIndex))
+        RecordLine = insPub.fncGridLineToRecordLine(insPub.Controls.DGV.CurrentCell.RowIndex)
         ' Any change value other than RecordNonChanged counts as changed.
         If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.ChangeField)) = DataStatus.RecordNonChanged Then
             RtnVal = False
@@ -292,7 +292,7 @@ Public Class _CurrentGrid
         If insPub.Controls.DGV.RowCount <= 0 Then
             Return False
         End If
-        RecordLine = insPub.fncGridLineToRecordLine(CInt(insPub.Controls.DGV.CurrentCell.RowIndex))
+        RecordLine = insPub.fncGridLineToRecordLine(insPub.Controls.DGV.CurrentCell.RowIndex)
 
         '現在行のステータスチェック
         If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
