@@ -157,7 +157,7 @@ Public Class ButtonControl
         If insPub.Columns(ColumnNo).EditType <> CellEdit.EditMode Then prvReadOnly = True
         strField = insPub.Columns(ColumnNo).Name
         If insPub.Controls.DGV(strField, DispLine).ReadOnly Then prvReadOnly = True
-        If CType(insPub.Controls.DGV(insPub.Systems.LockField, DispLine).Value, Integer) = 1 Then prvReadOnly = True
+        If CType(insPub.Controls.DGV(insPub.Systems.LockField, DispLine).Value, Integer) = LineLockMode.Lock Then prvReadOnly = True
 
         TableValue = insPub.fncKeyToTableValue(ColumnNo, prvlngKey, PubClass.ColumnNameType.Normal)
 

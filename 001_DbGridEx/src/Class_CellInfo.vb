@@ -53,12 +53,11 @@ Public Enum LineEditMode
 End Enum
 
 ''' <summary>
-''' Values of the hidden change and lock fields: 0 unchanged or unlocked, 1 changed or locked.
+''' Values of the hidden change field: 0 unchanged, 1 changed. The lock field holds LineLockMode.
 ''' </summary>
 Public Enum DataStatus
     RecordNonChanged = 0
     RecordChanged = 1
-    RecordLock = 1
 End Enum
 
 Public Enum LineChange

@@ -1634,7 +1634,7 @@ Public Class DbGridEx
         End If
         ' _ComboT is multiline in the designer, so Enter is swallowed here to keep a line break
         ' out of the text. PreviewKeyDown handles Enter as a cell move.
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = ControlChars.Cr Then
             e.Handled = True
             Exit Sub
         End If
@@ -1901,16 +1901,16 @@ Public Class DbGridEx
             Exit Sub
         End If
         If insPub.Systems.AllColumnReadOnly = False Then
-            If e.KeyChar = Chr(13) Or e.KeyChar = Chr(9) Then
+            If e.KeyChar = ControlChars.Cr Or e.KeyChar = ControlChars.Tab Then
                 e.Handled = True
                 Exit Sub
             End If
         Else
-            If e.KeyChar = Chr(9) Then
+            If e.KeyChar = ControlChars.Tab Then
                 e.Handled = True
                 Exit Sub
             End If
-            If e.KeyChar <> Chr(13) Then
+            If e.KeyChar <> ControlChars.Cr Then
                 Exit Sub
             End If
             e.Handled = True
@@ -2132,7 +2132,7 @@ Public Class DbGridEx
                         bitReadOnly = True
                     End If
                     dspInt = CInt(insPub.Controls.DGV.Item(insPub.Systems.LockField, RowNo).Value)
-                    If dspInt = 1 Then
+                    If dspInt = LineLockMode.Lock Then
                         bitReadOnly = True
                     End If
                     If bitReadOnly = True Then

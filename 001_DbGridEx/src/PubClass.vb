@@ -730,7 +730,7 @@ Public Class PubClass
     Public Function fncCellReadOnly(ByVal ColumnNo As Integer, ByVal DispLine As Integer) As Boolean
         If Columns(ColumnNo).EditType <> CellEdit.EditMode Then Return True
         If Controls.DGV.Item(Columns(ColumnNo).Name, DispLine).ReadOnly Then Return True
-        Return CInt(Controls.DGV.Item(Systems.LockField, DispLine).Value) = 1
+        Return CInt(Controls.DGV.Item(Systems.LockField, DispLine).Value) = LineLockMode.Lock
     End Function
     ''' <summary>
     ''' Draws a cell as the editors show it: BackColor over the cell, its right and bottom edges in
@@ -880,8 +880,8 @@ Public Class PubClass
     ''' flag.
     ''' </summary>
     Public Function fncEditModeSet(ByVal LineNo As Integer) As Boolean
-        If CInt(DataSets.GridTable.Rows(LineNo).Item(Systems.LockField)) = 0 Then
-            DataSets.GridTable.Rows(LineNo).Item(Systems.ChangeField) = 1
+        If CInt(DataSets.GridTable.Rows(LineNo).Item(Systems.LockField)) = LineLockMode.NoLock Then
+            DataSets.GridTable.Rows(LineNo).Item(Systems.ChangeField) = DataStatus.RecordChanged
             Select Case CInt(DataSets.GridTable.Rows(LineNo).Item(Systems.EditField))
                 Case LineEditMode.NewLine
                     DataSets.GridTable.Rows(LineNo).Item(Systems.EditField) = LineEditMode.NewEdit

@@ -594,7 +594,7 @@ Public Class TextBoxCommon
             Return True
         End If
 
-        If (e.KeyChar = Chr(8)) Then
+        If (e.KeyChar = ControlChars.Back) Then
             e.Handled = True
             Return False
         End If

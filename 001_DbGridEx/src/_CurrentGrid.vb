@@ -247,7 +247,7 @@ Public Class _CurrentGrid
         insPub.Cursors.FocusRecordNo = RecordLine
 
         'レコードがロックされていれば異常終了
-        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             ' A locked row is left as it is, and the call returns False.
             Return Nothing
         End If
@@ -295,7 +295,7 @@ Public Class _CurrentGrid
         RecordLine = insPub.fncGridLineToRecordLine(insPub.Controls.DGV.CurrentCell.RowIndex)
 
         '現在行のステータスチェック
-        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False
         End If
 
@@ -467,7 +467,7 @@ Public Class _CurrentGrid
         insPub.Cursors.FocusRecordNo = RecordLine
 
         ' The return value is the lock state before this call changes it.
-        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordNonChanged Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = LineLockMode.NoLock Then
             RtnVal = False
         Else
             RtnVal = True
@@ -475,7 +475,7 @@ Public Class _CurrentGrid
 
         If IsNothing(LockMode) = False Then
 
-            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode = True, DataStatus.RecordLock, DataStatus.RecordNonChanged)
+            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode = True, LineLockMode.Lock, LineLockMode.NoLock)
 
             '編集モードに応じたグリッド内容の処理
             GridLine = insPub.fncRecordLineToGridLine(RecordLine)
@@ -606,7 +606,7 @@ Public Class _CurrentGrid
         RtnVal = insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.EditField)
         If StatusType <> LineEditMode.NoSet Then
             '現在行のロックチェック(編集値の状態も同時に変更する)
-            If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 ' A locked row returns its old status with no write, the same result as a
                 ' successful set, so callers cannot tell the two apart.
                 Return RtnVal
@@ -721,11 +721,11 @@ Public Class _CurrentGrid
 
 
         '現在行のステータスチェック
-        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordLine).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False
         End If
 
-        If CInt(insPub.DataSets.GridTable.Rows(OtherRecordLine).Item(insPub.Systems.LockField)) = DataStatus.RecordLock Then
+        If CInt(insPub.DataSets.GridTable.Rows(OtherRecordLine).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False
         End If
 

@@ -246,7 +246,7 @@ Public Class _CurrentRecord
         End If
 
         ' Any nonzero ChangeField value means changed. Delete sets it back to 0.
-        If 0 = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.ChangeField)) Then
+        If DataStatus.RecordNonChanged = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.ChangeField)) Then
             blnChanged = False
         Else
             blnChanged = True
@@ -401,7 +401,7 @@ Public Class _CurrentRecord
         End If
 
         '----- 更新禁止レコードなら関数を抜ける -----
-        If CInt(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False
         End If
 
@@ -428,7 +428,7 @@ Public Class _CurrentRecord
             '----- 削除レコード設定 -----
             insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.EditField) = enumEditMode
             ' The change flag is cleared on delete, so Changed reports False for a deleted row.
-            insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.ChangeField) = 0
+            insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged
 
             Return True
         Else
@@ -471,7 +471,7 @@ Public Class _CurrentRecord
         End If
 
         '----- 更新禁止レコードなら関数を抜ける -----
-        If CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return enumEditMode
         End If
 
@@ -765,7 +765,7 @@ Public Class _CurrentRecord
             Return False
         End If
 
-        If 0 = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.LockField)) Then
+        If LineLockMode.NoLock = CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.LockField)) Then
             blnLock = False
         Else
             blnLock = True
@@ -777,7 +777,7 @@ Public Class _CurrentRecord
             ' Stored as 1 or 0. Delete, EditSet and Status treat exactly 1 as locked, while this
             ' method reads any nonzero value as locked. RecordNo() repeats the cursor checks and,
             ' when they pass, gives the same row as intRecord.
-            insPub.DataSets.GridTable.Rows(RecordNo()).Item(insPub.Systems.LockField) = IIf(LockMode, 1, 0)
+            insPub.DataSets.GridTable.Rows(RecordNo()).Item(insPub.Systems.LockField) = IIf(LockMode, LineLockMode.Lock, LineLockMode.NoLock)
             intGridLine = insPub.fncRecordLineToGridLine(intRecord)
             '----- データ設定列の制御設定 -----
             If intGridLine >= 0 Then
@@ -1043,7 +1043,7 @@ Public Class _CurrentRecord
         ' without the transitions used by EditSet or Delete, and the state before the write is
         ' returned. A locked row is left unchanged, and no error is set.
         If Not (StatusType = LineEditMode.NoSet) Then
-            If CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return enumEditMode
             Else
                 insPub.DataSets.GridTable.Rows(intRecord).Item(insPub.Systems.EditField) = StatusType

@@ -1353,10 +1353,10 @@ FINDEND:
         FocusRecord = insPub.fncGridLineToRecordLine(FocusGrid)
         MoveRecord = insPub.fncGridLineToRecordLine(MoveGrid)
         ' Both lock checks run before any write, so a refused move leaves both rows untouched.
-        If CInt(insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return (False)
         End If
-        If CInt(insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return (False)
         End If
         Dim OldValue As Object
@@ -1368,21 +1368,21 @@ FINDEND:
         insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(ChangeColumn) = NewValue
         insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(ChangeColumn) = OldValue
 
-        ' Edit state 1 becomes Edited and 4 becomes NewEdit. Any other state, deleted ones
+        ' NoEdit becomes Edited and NewLine becomes NewEdit. Any other state, deleted ones
         ' included, is kept as it is. ChangeField is set to 1 on both rows in every case.
-        If CInt(insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.EditField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.EditField)) = LineEditMode.NoEdit Then
             insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.EditField) = LineEditMode.Edited
-        ElseIf CInt(insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.EditField)) = 4 Then
+        ElseIf CInt(insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.EditField)) = LineEditMode.NewLine Then
             insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.EditField) = LineEditMode.NewEdit
         End If
-        insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.ChangeField) = 1
+        insPub.DataSets.GridTable.Rows.Item(FocusRecord).Item(insPub.Systems.ChangeField) = DataStatus.RecordChanged
 
-        If CInt(insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.EditField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.EditField)) = LineEditMode.NoEdit Then
             insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.EditField) = LineEditMode.Edited
-        ElseIf CInt(insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.EditField)) = 4 Then
+        ElseIf CInt(insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.EditField)) = LineEditMode.NewLine Then
             insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.EditField) = LineEditMode.NewEdit
         End If
-        insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.ChangeField) = 1
+        insPub.DataSets.GridTable.Rows.Item(MoveRecord).Item(insPub.Systems.ChangeField) = DataStatus.RecordChanged
 
         insPub.DataSets.GridSource.Sort = insPub.DataSets.GridSort
 
@@ -1718,7 +1718,7 @@ FINDEND:
         Dim SwLine As LineEditMode
         Record = insPub.fncGridLineToRecordLine(insPub.Cursors.FocusY)
         insPub.Cursors.FocusRecordNo = Record
-        If CInt(insPub.DataSets.GridTable.Rows(Record).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows(Record).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return (False)
         End If
         SwLine = insPub.DataSets.GridTable.Rows(Record).Item(insPub.Systems.EditField)
@@ -1739,7 +1739,7 @@ FINDEND:
         End If
         insPub.DataSets.GridTable.Rows(Record).Item(insPub.Systems.EditField) = SwLine
         ' ChangeField is cleared here, while ValueChange sets it to 1.
-        insPub.DataSets.GridTable.Rows(Record).Item(insPub.Systems.ChangeField) = 0
+        insPub.DataSets.GridTable.Rows(Record).Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged
         Return (True)
     End Function
 

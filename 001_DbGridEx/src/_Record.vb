@@ -306,10 +306,10 @@ L0:
         'シーケンシャルNo.
         insPub.DataSets.AddTable.Item(insPub.Systems.KeyField) = KeyCDX
         insPub.DataSets.AddTable.Item(insPub.Systems.EditField) = EditMode
-        insPub.DataSets.AddTable.Item(insPub.Systems.ChangeField) = 0
+        insPub.DataSets.AddTable.Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged
         ' The lock column holds 1 for read-only and 0 otherwise. Delete, EditSet, Status and
         ' CurrentDelete all compare against exactly 1.
-        insPub.DataSets.AddTable.Item(insPub.Systems.LockField) = IIf(ReadOnlySet = True, 1, 0)
+        insPub.DataSets.AddTable.Item(insPub.Systems.LockField) = IIf(ReadOnlySet = True, LineLockMode.Lock, LineLockMode.NoLock)
 
         '更新データを格納
         insPub.DataSets.GridTable.Rows.Add(insPub.DataSets.AddTable)
@@ -447,7 +447,7 @@ L0:
 
         ' A change flag other than 0 means changed. Delete and CurrentDelete reset it to 0.
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
-            If 0 = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField)) Then
+            If DataStatus.RecordNonChanged = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField)) Then
                 Changed = False
             Else
                 Changed = True
@@ -932,7 +932,7 @@ L0:
 
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
             ' A locked row is not deleted.
-            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return False
             End If
             ' Deleting only moves a row into a deleted state; the row stays in GridTable. NoEdit
@@ -959,7 +959,7 @@ L0:
 
             insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField) = EditFlg        'Edit状態をセット
             ' The change flag is reset to 0, so Changed reports False for a deleted row.
-            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField) = 0       'チェンジフラグを更新
+            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged       'チェンジフラグを更新
 
             Return True
         End If
@@ -987,7 +987,7 @@ L0:
 
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
             ' On a locked row this returns Unknown and leaves the state untouched.
-            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return LineEditMode.Unknown
             End If
             ' Marks the row as edited and returns the resulting state. NewLine becomes NewEdit,
@@ -1239,7 +1239,7 @@ S110:
 
         insPub.ErrorNo = Message.ErrorCodes.No_Error
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
-            If 0 = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) Then
+            If LineLockMode.NoLock = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) Then
                 RetData = False                                                         'OK:処理可能
             Else
                 RetData = True                                                         'OK:処理不可
@@ -1254,7 +1254,7 @@ S110:
         ' A call with only RecordNo reads the lock and changes nothing.
         If IsNothing(LockMode) = False Then
 
-            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode = True, 1, 0)
+            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode = True, LineLockMode.Lock, LineLockMode.NoLock)
 
             Dim Nrow As Integer
             Nrow = insPub.fncRecordLineToGridLine(RecordNo)                                   '行位置を取得
@@ -1426,7 +1426,7 @@ S110:
             '設定を行う場合
             If StatusType <> LineEditMode.NoSet Then
                 ' A locked row refuses the change and returns Unknown instead of its state.
-                If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+                If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                     Return LineEditMode.Unknown
                 End If
 
@@ -1644,7 +1644,7 @@ S110:
         ' here, before indexing the table.
         If insPub.Records.DataSetBOF = True Or insPub.Records.DataSetEOF = True Then Return False       'OK:失敗
 
-        If CInt(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False                                                               'OK:失敗
         End If
 
@@ -1671,7 +1671,7 @@ S110:
             End If
 
             insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.EditField) = EditFlg        'Edit状態をセット
-            insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.ChangeField) = 0       'チェンジフラグを更新
+            insPub.DataSets.GridTable.Rows(insPub.Records.DataSetRecNo).Item(insPub.Systems.ChangeField) = DataStatus.RecordNonChanged       'チェンジフラグを更新
 
             Return True
         End If
@@ -2104,42 +2104,42 @@ S110:
             Return False
         End If
 
-        If tempVal >= 32 Then                                                               '1:新規 かつ 削除
+        If tempVal >= LineStatus.NewDelete Then                                             '1:新規 かつ 削除
             insPub.Filters.NewDel = True
-            tempVal = tempVal - 32
+            tempVal = tempVal - LineStatus.NewDelete
         Else
             insPub.Filters.NewDel = False
         End If
 
-        If tempVal >= 16 Then                                                               '1:新規 かつ 変更 
+        If tempVal >= LineStatus.NewEdit Then                                               '1:新規 かつ 変更 
             insPub.Filters.NewEdit = True
-            tempVal = tempVal - 16
+            tempVal = tempVal - LineStatus.NewEdit
         Else
             insPub.Filters.NewEdit = False
         End If
 
-        If tempVal >= 8 Then                                                                '1:新規 
+        If tempVal >= LineStatus.NewLine Then                                               '1:新規 
             insPub.Filters.NewLine = True
-            tempVal = tempVal - 8
+            tempVal = tempVal - LineStatus.NewLine
         Else
             insPub.Filters.NewLine = False
         End If
 
-        If tempVal >= 4 Then                                                                '1:無変更 かつ 削除
+        If tempVal >= LineStatus.NormalDelete Then                                          '1:無変更 かつ 削除
             insPub.Filters.NormalDel = True
-            tempVal = tempVal - 4
+            tempVal = tempVal - LineStatus.NormalDelete
         Else
             insPub.Filters.NormalDel = False
         End If
 
-        If tempVal >= 2 Then                                                                '1:無変更 かつ 変更　
+        If tempVal >= LineStatus.NormalEdit Then                                            '1:無変更 かつ 変更　
             insPub.Filters.NormalEdit = True
-            tempVal = tempVal - 2
+            tempVal = tempVal - LineStatus.NormalEdit
         Else
             insPub.Filters.NormalEdit = False
         End If
 
-        If tempVal >= 1 Then
+        If tempVal >= LineStatus.NormalLine Then
             insPub.Filters.NormalLine = True
         Else
             insPub.Filters.NormalLine = False

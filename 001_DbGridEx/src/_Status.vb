@@ -21,7 +21,7 @@ Public Class _Status
         insPub.ErrorNo = Message.ErrorCodes.No_Error
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
             ' Any nonzero value in the change field counts as changed.
-            If 0 = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField)) Then
+            If DataStatus.RecordNonChanged = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField)) Then
                 Changed = False
             Else
                 Changed = True
@@ -58,7 +58,7 @@ Public Class _Status
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_RangeOver, "Status.CurrentChanged", "", RecordNo)
             Return ChangedStatus
         Else
-            If 0 = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField)) Then
+            If DataStatus.RecordNonChanged = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.ChangeField)) Then
                 ChangedStatus = False
             Else
                 ChangedStatus = True
@@ -85,7 +85,7 @@ Public Class _Status
         ' first.
         RecordNo = insPub.fncGridLineToRecordLine(insPub.Controls.DGV.CurrentCell.RowIndex)
         ' Only a lock value of exactly 1 blocks the change.
-        If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False
         End If
         EditStatus = CType(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField), LineEditMode)
@@ -119,7 +119,7 @@ Public Class _Status
         Dim RecordNo As Integer
         Dim EditStatus As LineEditMode
         RecordNo = insPub.fncGridLineToRecordLine(insPub.Controls.DGV.CurrentCell.RowIndex)
-        If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+        If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
             Return False
         End If
         EditStatus = CType(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField), LineEditMode)
@@ -157,7 +157,7 @@ Public Class _Status
             insPub.ErrorNo = insMsg.MsgDisp(Message.ErrorCodes.Record_RangeOver, "Status.CurrentRecordEditSet", "", RecordNo)
             Return EditStatus
         Else
-            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return EditStatus
             End If
             EditStatus = CType(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField), LineEditMode)
@@ -208,7 +208,7 @@ Public Class _Status
             EditStatus = CType(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField), LineEditMode)
         End If
         If Status <> LineEditMode.NoSet Then
-            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return EditStatus
             End If
             insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField) = Status
@@ -227,7 +227,7 @@ Public Class _Status
         insPub.ErrorNo = Message.ErrorCodes.No_Error
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
             ' A locked row returns Unknown, not its stored state.
-            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return EditStatus
             End If
             EditStatus = CType(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField), LineEditMode)
@@ -265,7 +265,7 @@ Public Class _Status
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
             ' Here any nonzero value reads as locked, while the other methods treat only 1 as
             ' locked.
-            If 0 = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) Then
+            If LineLockMode.NoLock = CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) Then
                 LockStatus = False
             Else
                 LockStatus = True
@@ -277,7 +277,7 @@ Public Class _Status
         ' Lock(n) without a second argument only reads the lock of row n.
         If Not IsNothing(LockMode) Then
             ' Stored as 1 or 0, which matches the "= 1" test the other methods use.
-            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode.Value, 1, 0)
+            insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField) = IIf(LockMode.Value, LineLockMode.Lock, LineLockMode.NoLock)
             Dim GridLineNo As Integer
             GridLineNo = insPub.fncRecordLineToGridLine(RecordNo)
             ' The table value is written either way. Grid cells are changed only for a
@@ -311,7 +311,7 @@ Public Class _Status
         insPub.ErrorNo = Message.ErrorCodes.No_Error
         If 0 <= RecordNo And RecordNo < insPub.DataSets.GridTable.Rows.Count Then
             EditStatus = CType(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.EditField), LineEditMode)
-            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = 1 Then
+            If CInt(insPub.DataSets.GridTable.Rows(RecordNo).Item(insPub.Systems.LockField)) = LineLockMode.Lock Then
                 Return EditStatus
             End If
             If Status <> LineEditMode.NoSet Then
