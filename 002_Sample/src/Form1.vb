@@ -20,25 +20,22 @@ Public Class Form1
         '          項目KEY Caption         項目サイズ(ドット軸) 項目サイズ(文字軸) 項目属性
 
         With DbGridEx1.Grid.Column
-            .Add("gakunen", "学年", 32, 70, 10, 1)
-            .EditMode("gakunen", 1)
-            .IME("gakunen", 3)
-            .CellPosition("gakunen", 21)
-            .Add("kyouka", "教科", 32, 80, 10, 1)
-            .EditMode("kyouka", 1)
-            .IME("kyouka", 3)
-            .CellPosition("kyouka", 21)
-            .Add("kamoku", "科目", 1, 150, 20, 1)
-            .EditMode("kamoku", 1)
-            .IME("kamoku", 4)
-            .CellPosition("kamoku", 21)
-            ' The attribute is written as a sum, here 2 + 1 + 8 = 11. The parts are distinct
-            ' powers of two, so the sum equals a bitwise Or. A part that is added twice would
-            ' carry into another bit instead of having no effect.
-            .Add("tani", "単位", 2 + 1 + 8, 60, 10, 1)
-            .EditMode("tani", 1)
-            .IME("tani", 1)
-            .CellPosition("tani", 22)
+            .Add("gakunen", "学年", DbGridEx.ColumnType.DropDownList, 70, 10, DbGridEx.CellEdit.EditMode)
+            .EditMode("gakunen", DbGridEx.CellEdit.EditMode)
+            .IME("gakunen", DbGridEx.IMEtype.IMEoff)
+            .CellPosition("gakunen", DbGridEx.DispPosition.MidLeft)
+            .Add("kyouka", "教科", DbGridEx.ColumnType.DropDownList, 80, 10, DbGridEx.CellEdit.EditMode)
+            .EditMode("kyouka", DbGridEx.CellEdit.EditMode)
+            .IME("kyouka", DbGridEx.IMEtype.IMEoff)
+            .CellPosition("kyouka", DbGridEx.DispPosition.MidLeft)
+            .Add("kamoku", "科目", DbGridEx.ColumnType.StringType, 150, 20, DbGridEx.CellEdit.EditMode)
+            .EditMode("kamoku", DbGridEx.CellEdit.EditMode)
+            .IME("kamoku", DbGridEx.IMEtype.Hiragana)
+            .CellPosition("kamoku", DbGridEx.DispPosition.MidLeft)
+            .Add("tani", "単位", DbGridEx.ColumnType.LongType, 60, 10, DbGridEx.CellEdit.EditMode)
+            .EditMode("tani", DbGridEx.CellEdit.EditMode)
+            .IME("tani", DbGridEx.IMEtype.Numeric)
+            .CellPosition("tani", DbGridEx.DispPosition.MidCenter)
             ' The column Line and the header Line are set as a pair for tani, sentaku and memo.
             ' Change both of them together.
             .Line("tani", 1, 1)
@@ -47,18 +44,18 @@ Public Class Form1
             With DbGridEx1.Grid.Header
                 .Line("tani", 1, 1)
             End With
-            .Add("sentaku", "選択", 1 + 4 + 16, 60, 10, 1)
-            .EditMode("sentaku", 1)
-            .IME("sentaku", 1)
-            .CellPosition("sentaku", 22)
+            .Add("sentaku", "選択", DbGridEx.ColumnType.CheckBoxType, 60, 10, DbGridEx.CellEdit.EditMode)
+            .EditMode("sentaku", DbGridEx.CellEdit.EditMode)
+            .IME("sentaku", DbGridEx.IMEtype.Numeric)
+            .CellPosition("sentaku", DbGridEx.DispPosition.MidCenter)
             .Line("sentaku", 1, 1)
             With DbGridEx1.Grid.Header
                 .Line("sentaku", 1, 1)
             End With
-            .Add("memo", "備考", 1, 180, 10, 1)
-            .EditMode("memo", 1)
-            .IME("memo", 4)
-            .CellPosition("memo", 21)
+            .Add("memo", "備考", DbGridEx.ColumnType.StringType, 180, 10, DbGridEx.CellEdit.EditMode)
+            .EditMode("memo", DbGridEx.CellEdit.EditMode)
+            .IME("memo", DbGridEx.IMEtype.Hiragana)
+            .CellPosition("memo", DbGridEx.DispPosition.MidLeft)
             .Line("memo", 1, 1)
             With DbGridEx1.Grid.Header
                 .Line("memo", 1, 1)
