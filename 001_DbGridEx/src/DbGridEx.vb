@@ -289,46 +289,46 @@ Public Class DbGridEx
         End Get
         Set(ByVal value As String)
             Dim intP As Integer
-            Dim str1 As String
-            Dim str2 As String
+            Dim strTag As String
+            Dim strValue As String
 
-            str1 = UCase(value)
-            If InStr(str1, "BACKCOLOREXTMODE") > 0 Then
-                intP = InStr(str1, "=")
+            strTag = UCase(value)
+            If InStr(strTag, "BACKCOLOREXTMODE") > 0 Then
+                intP = InStr(strTag, "=")
                 If intP > 0 Then
-                    str2 = Mid(str1, intP + 1)
-                    str2 = Trim(str2)
-                    If str2 = "TRUE" Then
+                    strValue = Mid(strTag, intP + 1)
+                    strValue = Trim(strValue)
+                    If strValue = "TRUE" Then
                         insPub.Colors.BackColorExtMode = True
-                    ElseIf str2 = "FALSE" Then
+                    ElseIf strValue = "FALSE" Then
                         insPub.Colors.BackColorExtMode = False
                     Else
                     End If
                 End If
-            ElseIf InStr(str1, "FOCUSBACKCOLOR") > 0 Then
-                intP = InStr(str1, "=")
+            ElseIf InStr(strTag, "FOCUSBACKCOLOR") > 0 Then
+                intP = InStr(strTag, "=")
                 If intP > 0 Then
-                    str2 = Mid(str1, intP + 1)
-                    str2 = Trim(str2)
-                    insPub.Colors.FocusBackColor = System.Drawing.ColorTranslator.FromHtml(str2)
+                    strValue = Mid(strTag, intP + 1)
+                    strValue = Trim(strValue)
+                    insPub.Colors.FocusBackColor = System.Drawing.ColorTranslator.FromHtml(strValue)
                 End If
-            ElseIf InStr(str1, "MAGNIFICATION") > 0 Then
-                intP = InStr(str1, "=")
+            ElseIf InStr(strTag, "MAGNIFICATION") > 0 Then
+                intP = InStr(strTag, "=")
                 If intP > 0 Then
-                    str2 = Mid(str1, intP + 1)
-                    str2 = Trim(str2)
+                    strValue = Mid(strTag, intP + 1)
+                    strValue = Trim(strValue)
                     ' Val gives 0 for text that is not a number. That makes every fncMagnification
                     ' result 0 and shrinks the layout to nothing.
-                    insPub.Fonts.FontSize = insPub.Fonts.FontSize / insPub.Sizes.Magnification * Val(str2)
-                    insPub.Sizes.Magnification = Val(str2)
+                    insPub.Fonts.FontSize = insPub.Fonts.FontSize / insPub.Sizes.Magnification * Val(strValue)
+                    insPub.Sizes.Magnification = Val(strValue)
                     insPub.Sizes.ComboBWidth_R = fncMagnification(insPub.Sizes.ComboBWidth)
                 End If
-            ElseIf InStr(str1, "READONLYBACKCOLOR") > 0 Then
-                intP = InStr(str1, "=")
+            ElseIf InStr(strTag, "READONLYBACKCOLOR") > 0 Then
+                intP = InStr(strTag, "=")
                 If intP > 0 Then
-                    str2 = Mid(str1, intP + 1)
-                    str2 = Trim(str2)
-                    insPub.Colors.ReadOnlyBackColor = System.Drawing.ColorTranslator.FromHtml(str2)
+                    strValue = Mid(strTag, intP + 1)
+                    strValue = Trim(strValue)
+                    insPub.Colors.ReadOnlyBackColor = System.Drawing.ColorTranslator.FromHtml(strValue)
                 End If
             Else
                 insPub.Systems.Tag = value
