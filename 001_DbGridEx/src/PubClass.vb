@@ -603,7 +603,7 @@ Public Class PubClass
             End If
         Next
         If Move = True Then
-
+            Cursors.LastCell = False
         ElseIf (Controls.DGV.RowCount - 1) = Cursors.FocusY Then
             MoveError = True
             Cursors.LastCell = True
