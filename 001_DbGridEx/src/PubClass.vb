@@ -672,7 +672,7 @@ Public Class PubClass
             I = I - 1
         Loop
         If Move = True Then
-
+            Cursors.LastCell = False
         ElseIf Cursors.FocusY = 0 Then
             MoveError = False
             Cursors.LastCell = False

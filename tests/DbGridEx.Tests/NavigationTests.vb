@@ -50,9 +50,12 @@ Public Class NavigationTests
             Keys(Enter)
             MoveTo(F, "tani", 10)
             Keys(Enter)
+            MoveTo(F, "memo", 10)
+            Keys(Enter, Left)
             Assert.Equal({"AddressChange gakunen 0", "AddressChange kyouka 0", "AddressChange tani 0",
                           "AddressChange memo 10", "RowChange 10", "LastCell memo 10",
-                          "AddressChange tani 10", "AddressChange sentaku 10"},
+                          "AddressChange tani 10", "AddressChange sentaku 10",
+                          "AddressChange memo 10", "LastCell memo 10", "AddressChange sentaku 10"},
                          Events.Where(Function(E) E <> "RowChange 0"))
         Finally
             F.Close()
