@@ -319,9 +319,7 @@ Public Class DbGridEx
                     strValue = Trim(strValue)
                     ' Val gives 0 for text that is not a number. That makes every fncMagnification
                     ' result 0 and shrinks the layout to nothing.
-                    insPub.Fonts.FontSize = insPub.Fonts.FontSize / insPub.Sizes.Magnification * Val(strValue)
-                    insPub.Sizes.Magnification = Val(strValue)
-                    insPub.Sizes.ComboBWidth_R = fncMagnification(insPub.Sizes.ComboBWidth)
+                    Magnification = Val(strValue)
                 End If
             ElseIf InStr(strTag, "READONLYBACKCOLOR") > 0 Then
                 intP = InStr(strTag, "=")
