@@ -2262,6 +2262,7 @@ ErrorProc:
     ''' Closes any open editor while focus is still inside the control, as on row removal.
     ''' </summary>
     Private Sub _DGV_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles _DGV.Scroll
+        Call insPub.fncFirstRowSync()
         If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
             Exit Sub
         End If

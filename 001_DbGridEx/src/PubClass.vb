@@ -305,6 +305,8 @@ Public Class PubClass
     Public Arias() As AriaStructure
     Public ErrorNo As Message.ErrorCodes
     Private insMsg As New Message
+    ' The first displayed row as fncFirstRowSync last left it in step.
+    Private prvFirstRow As Integer
     Public FieldControl As New FieldControlClass
     Public TextBoxCommonEdit As New TextBoxCommon
     Public TextBoxCommonDisp As New TextBoxCommon
@@ -426,6 +428,7 @@ Public Class PubClass
         Dim StartLine As Integer
         ' With no rows there is no displayed cell to read, so the top line is taken as 0.
         If Controls.DGV.RowCount > 0 Then
+            Call fncFirstRowSync()
             StartLine = Controls.DGV.FirstDisplayedScrollingRowIndex
         Else
             StartLine = 0
@@ -464,6 +467,35 @@ Public Class PubClass
             Jobs.Y2 = Arias(ColumnNo).CellY2_R + VerticalOffset
             Jobs.CellActive = Arias(ColumnNo).CellActive
         End If
+        Return True
+    End Function
+    ''' <summary>
+    ''' Keeps FirstDisplayedScrollingRowIndex and the first row that the grid paints in step under
+    ''' Mono, where the property only stores a value and the grid paints, hit-tests and scrolls from
+    ''' its private first_row_index. A row set on the property since the last call is scrolled to
+    ''' the top as far as the grid goes; otherwise the property takes the row that the grid has
+    ''' scrolled to by itself. On .NET the private member is missing and nothing changes.
+    ''' </summary>
+    Public Function fncFirstRowSync() As Boolean
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim FirstRow As Reflection.FieldInfo = GetType(DataGridView).GetField("first_row_index", Flags)
+        If FirstRow Is Nothing Then
+            Return False
+        End If
+        If Controls.DGV.FirstDisplayedScrollingRowIndex <> prvFirstRow Then
+            ' The bar is set to the height of the rows above and the grid scrolls as a move of its
+            ' thumb does. For example, rows of 51 and row 4 give 204.
+            Dim Bar As ScrollBar = CType(GetType(DataGridView).GetProperty("VerticalScrollBar", Flags).GetValue(Controls.DGV, Nothing), ScrollBar)
+            Dim Offset As Integer = 0
+            For Row As Integer = 0 To Controls.DGV.FirstDisplayedScrollingRowIndex - 1
+                Offset += Controls.DGV.Rows(Row).Height
+            Next
+            prvFirstRow = Controls.DGV.FirstDisplayedScrollingRowIndex
+            Bar.Value = Math.Min(Offset, Bar.Maximum)
+            GetType(DataGridView).GetMethod("OnVScrollBarScroll", Flags).Invoke(Controls.DGV, New Object() {Bar, New ScrollEventArgs(ScrollEventType.ThumbPosition, Bar.Value)})
+        End If
+        Controls.DGV.FirstDisplayedScrollingRowIndex = CInt(FirstRow.GetValue(Controls.DGV))
+        prvFirstRow = Controls.DGV.FirstDisplayedScrollingRowIndex
         Return True
     End Function
     ''' <summary>

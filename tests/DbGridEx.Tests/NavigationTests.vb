@@ -1,7 +1,8 @@
 Imports DbGridEx
 
 ''' <summary>
-''' Button cells, CellFocus, moving between editable cells, DoubleClick on Enter and RowChange.
+''' Button cells, CellFocus, moving between editable cells, rows out of view, DoubleClick on Enter
+''' and RowChange.
 ''' </summary>
 Public Class NavigationTests
 
@@ -57,6 +58,44 @@ Public Class NavigationTests
                           "AddressChange tani 10", "AddressChange sentaku 10",
                           "AddressChange memo 10", "LastCell memo 10", "AddressChange sentaku 10"},
                          Events.Where(Function(E) E <> "RowChange 0"))
+        Finally
+            F.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RowsOutOfViewAreDrawnAndEditedWhereTheGridShowsThem()
+        Dim F As Global.Sample.Form1 = Open()
+        Dim View As DataGridView = CType(Part(F, "_DGV"), DataGridView)
+        Dim Editor As Control = Part(F, "_TextE")
+        ' The row that the grid shows at a point of the grid control, by its own hit test.
+        Dim RowAt = Function(X As Integer, Y As Integer) View.HitTest(X - View.Left, Y - View.Top).RowIndex
+        Try
+            MoveTo(F, "kamoku", 0)
+            Dim Cell As Rectangle = Editor.Bounds
+            Dim Bar As VScrollBar = View.Controls.OfType(Of VScrollBar)().First()
+            Click(Bar, Bar.Width \ 2, Bar.Height - 5)
+            Click(Bar, Bar.Width \ 2, Bar.Height - 5)
+            Assert.Equal(2, View.FirstDisplayedScrollingRowIndex)
+            Assert.Equal(2, RowAt(Cell.X, Cell.Y))
+            ' A press on the third row shown edits that row's record, and Down past the rows shown
+            ' scrolls as far as the grid goes, with the editor on the current record.
+            Click(Grid(F), Cell.X + 5, Cell.Y + View.Rows(0).Height * 2 + 5)
+            Dim EditsLine = Sub(Line As Integer)
+                                Assert.Equal(Line, View.CurrentCellAddress.Y)
+                                Assert.Equal(Line, RowAt(Editor.Left + 5, Editor.Top + 5))
+                                Assert.Equal(View.Item("kamoku", Line).Value, Editor.Text)
+                                Assert.Equal(View.FirstDisplayedScrollingRowIndex, RowAt(Cell.X, Cell.Y))
+                            End Sub
+            EditsLine(4)
+            Keys(Down, Down, Down, Down)
+            EditsLine(8)
+            ' データ登録 again empties the grid, which goes back to its first row without a scroll.
+            Press(F, "Button1")
+            Assert.Equal(View.FirstDisplayedScrollingRowIndex, RowAt(Cell.X, Cell.Y))
+            ' CurrentGrid.RowMove has scrolled both by the time it returns.
+            Grid(F).CurrentGrid.RowMove(8)
+            Assert.Equal(View.FirstDisplayedScrollingRowIndex, RowAt(Cell.X, Cell.Y))
         Finally
             F.Close()
         End Try
