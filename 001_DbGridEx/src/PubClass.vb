@@ -305,8 +305,10 @@ Public Class PubClass
     Public Arias() As AriaStructure
     Public ErrorNo As Message.ErrorCodes
     Private insMsg As New Message
-    ' The first displayed row as fncFirstRowSync last left it in step.
+    ' The first displayed row as fncFirstRowSync last left it in step, and Mono's private first
+    ' row that it reads (Nothing on .NET). fncAriaMake calls it for every cell it places.
     Private prvFirstRow As Integer
+    Private Shared ReadOnly prvFirstRowField As Reflection.FieldInfo = GetType(DataGridView).GetField("first_row_index", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
     Public FieldControl As New FieldControlClass
     Public TextBoxCommonEdit As New TextBoxCommon
     Public TextBoxCommonDisp As New TextBoxCommon
@@ -477,12 +479,11 @@ Public Class PubClass
     ''' scrolled to by itself. On .NET the private member is missing and nothing changes.
     ''' </summary>
     Public Function fncFirstRowSync() As Boolean
-        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
-        Dim FirstRow As Reflection.FieldInfo = GetType(DataGridView).GetField("first_row_index", Flags)
-        If FirstRow Is Nothing Then
+        If prvFirstRowField Is Nothing Then
             Return False
         End If
         If Controls.DGV.FirstDisplayedScrollingRowIndex <> prvFirstRow Then
+            Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
             ' The bar is set to the height of the rows above and the grid scrolls as a move of its
             ' thumb does. For example, rows of 51 and row 4 give 204.
             Dim Bar As ScrollBar = CType(GetType(DataGridView).GetProperty("VerticalScrollBar", Flags).GetValue(Controls.DGV, Nothing), ScrollBar)
@@ -490,11 +491,13 @@ Public Class PubClass
             For Row As Integer = 0 To Controls.DGV.FirstDisplayedScrollingRowIndex - 1
                 Offset += Controls.DGV.Rows(Row).Height
             Next
+            ' Taken before the scroll, whose Scroll event calls back here and must find the two in
+            ' step.
             prvFirstRow = Controls.DGV.FirstDisplayedScrollingRowIndex
             Bar.Value = Math.Min(Offset, Bar.Maximum)
             GetType(DataGridView).GetMethod("OnVScrollBarScroll", Flags).Invoke(Controls.DGV, New Object() {Bar, New ScrollEventArgs(ScrollEventType.ThumbPosition, Bar.Value)})
         End If
-        Controls.DGV.FirstDisplayedScrollingRowIndex = CInt(FirstRow.GetValue(Controls.DGV))
+        Controls.DGV.FirstDisplayedScrollingRowIndex = CInt(prvFirstRowField.GetValue(Controls.DGV))
         prvFirstRow = Controls.DGV.FirstDisplayedScrollingRowIndex
         Return True
     End Function
