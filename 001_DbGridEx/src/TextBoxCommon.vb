@@ -80,7 +80,8 @@ Public Class TextBoxCommon
     End Structure
     ''' <summary>
     ''' KeyCanDown and KeyCanPress mean PreviewKeyDown already applied the key, so the next KeyDown
-    ''' and KeyPress are swallowed once.
+    ''' and KeyPress are swallowed once. Caret keys and Delete raise no KeyPress, so PreviewKeyDown
+    ''' clears KeyCanPress first: it only ever swallows the KeyPress of the key that set it.
     ''' </summary>
     Private Structure StatusStructure
         Public FormatDisp As Boolean
@@ -677,7 +678,8 @@ Public Class TextBoxCommon
     ''' properties. It returns False for keys left to the box or the host (function keys, Tab,
     ''' Escape, read-only boxes, rejected keys in numeric slots). Otherwise it returns True. When
     ''' KeyCanDown and KeyCanPress are set, the following KeyDown and KeyPress are swallowed once,
-    ''' so the box never inserts the character a second time.
+    ''' so the box never inserts the character a second time. A KeyCanPress left by a key without a
+    ''' KeyPress is cleared here, so the next character typed is kept.
     ''' </summary>
     Public Function Event_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs, ByRef TextB As TextBox) As Boolean
 
@@ -692,6 +694,7 @@ Public Class TextBoxCommon
         Me.EventKeys.RightKey = False
         Me.EventKeys.LeftKey = False
         Me.EventKeys.Tab = False
+        Me.StatusS.KeyCanPress = False
 
         ' Kept for the caret timer, which has no box argument.
         Me.cntText = TextB
@@ -1463,8 +1466,8 @@ Public Class TextBoxCommon
 
         End If
 
-        ' String mode and navigation flags fall through with KeyCanDown and KeyCanPress untouched,
-        ' so the box handles the key itself.
+        ' String mode and navigation flags fall through with KeyCanDown untouched and KeyCanPress
+        ' clear, so the box handles the key itself.
         Return True
 
     End Function

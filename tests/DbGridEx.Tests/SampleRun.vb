@@ -14,6 +14,7 @@ Public Module SampleRun
     Public Const Up As Integer = &HFF52
     Public Const Right As Integer = &HFF53
     Public Const Down As Integer = &HFF54
+    Public Const [End] As Integer = &HFF57
     Public Const Space As Integer = &H20
 
     <DllImport("libX11.so.6")> Private Function XOpenDisplay(ByVal Name As IntPtr) As IntPtr

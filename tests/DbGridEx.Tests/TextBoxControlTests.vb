@@ -35,6 +35,15 @@ Public Class TextBoxControlTests
     End Sub
 
     <Fact>
+    Public Sub EveryLetterTypedAfterACaretKeyIsKept()
+        MoveTo(F, "kamoku", 0)
+        Keys([End])
+        Type("abc")
+        Keys(Enter)
+        Assert.Equal("現代文abc", Grid(F).Record.Value("kamoku", 0))
+    End Sub
+
+    <Fact>
     Public Sub LeavingTheGridEndsTheEditOfTheEditedCell()
         ' Sorted so, display line 1 holds record 4.
         Grid(F).Grid.Sort = "tani DESC, kyouka DESC"
