@@ -1830,25 +1830,6 @@ Public Class DbGridEx
         End If
     End Sub
 
-    Private Sub _DGV_CellMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles _DGV.CellMouseDown
-        If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
-            Exit Sub
-        End If
-        If bitClose = True Then
-            Exit Sub
-        End If
-        insPub.Systems.MouseClick = True
-        If e.Button = System.Windows.Forms.MouseButtons.Left Then
-            insPub.Systems.MuseLButton = True
-            insPub.Systems.MuseRButton = False
-            Call fncClick()
-        ElseIf e.Button = System.Windows.Forms.MouseButtons.Right Then
-            insPub.Systems.MuseLButton = False
-            insPub.Systems.MuseRButton = True
-            Call fncClick()
-        End If
-    End Sub
-
     ''' <summary>
     ''' RowChange is put off 50 ms so the tick reads the current cell after the grid has settled.
     ''' Row removal starts the same timer.
@@ -1945,6 +1926,34 @@ Public Class DbGridEx
                 insPub.Controls.TIMER_COMBO.Interval = 100
                 insPub.Controls.TIMER_COMBO.Start()
             End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The press is read before the grid acts on it, as .NET raises CellMouseDown. Mono's grid makes
+    ''' the pressed cell current, and scrolls a row that is not fully shown into view, before it
+    ''' raises CellMouseDown, so fncClick would count the hit from the rows after that scroll. A
+    ''' press on no cell or header is left alone, as .NET raises no CellMouseDown for it.
+    ''' </summary>
+    Private Sub _DGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _DGV.MouseDown
+        If _DGV.HitTest(e.X, e.Y).Type = DataGridViewHitTestType.None Then
+            Exit Sub
+        End If
+        If insPub.ErrorNo <> Message.ErrorCodes.No_Error Then
+            Exit Sub
+        End If
+        If bitClose = True Then
+            Exit Sub
+        End If
+        insPub.Systems.MouseClick = True
+        If e.Button = System.Windows.Forms.MouseButtons.Left Then
+            insPub.Systems.MuseLButton = True
+            insPub.Systems.MuseRButton = False
+            Call fncClick()
+        ElseIf e.Button = System.Windows.Forms.MouseButtons.Right Then
+            insPub.Systems.MuseLButton = False
+            insPub.Systems.MuseRButton = True
+            Call fncClick()
         End If
     End Sub
 

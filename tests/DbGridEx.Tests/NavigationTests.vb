@@ -102,6 +102,24 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
+    Public Sub APressOnARecordCutOffAtTheBottomEditsThatRecord()
+        Dim F As Global.Sample.Form1 = Open()
+        Dim View As DataGridView = CType(Part(F, "_DGV"), DataGridView)
+        Try
+            Dim Cell As Rectangle = CellArea(F, "kamoku", 0)
+            ' Six records are shown whole; the seventh, 書道, only in part.
+            Assert.Equal(6, View.DisplayedRowCount(False))
+            Click(Grid(F), Cell.X + 5, Cell.Y + View.Rows(0).Height * 6 + 5)
+            Type("zz")
+            Keys(Enter)
+            Assert.Equal("zz", Grid(F).Record.Value("kamoku", 6))
+            Assert.Equal("音楽", Grid(F).Record.Value("kamoku", 7))
+        Finally
+            F.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EnterRaisesDoubleClickWhenEveryColumnIsReadOnly()
         Dim F As Form = OpenGrid(Sub(G)
                                      G.Grid.Column.Add("name", "名前", ColumnType.StringType, 100, 10, CellEdit.ReadOnlyMode)
